@@ -43,9 +43,10 @@ Partial Public Class MainWindow
     ''' set, it uses the default browser. Otherwise it tries, in order: the already initialised
     ''' WebView2, a new WebView2 environment in UserProfile_AppData_Directory_Temp, one in a fixed
     ''' folder under roaming AppData, the legacy WebBrowser, the microsoft-edge: protocol, and
-    ''' finally the default browser.
+    ''' finally the default browser. With bInzien no intake ID is asked for, and the portal's
+    ''' machtigingen page for viewing authorisations is opened instead.
     ''' </summary>
-    Private Async Sub ShowWebsite_Aanvragen(bDelay As Boolean)
+    Private Async Sub ShowWebsite_Aanvragen(bDelay As Boolean, Optional bInzien As Boolean = False)
         Mouse.OverrideCursor = Cursors.Wait
         Try
             If bDelay Then
@@ -72,11 +73,11 @@ Partial Public Class MainWindow
             DoEvents()
 
 
-            Dim lngID = GetInstroomID(GetCurrentTag)
+            Dim lngID = If(bInzien, 0, GetInstroomID(GetCurrentTag))
             Dim strID As String = lngID.ToString
             ' Val returns 0 for "0" and for text without a leading number, so both skip to the
             ' intake ID = 0 branch.
-            If Val(strID) <> 0 Then
+            If bInzien OrElse Val(strID) <> 0 Then
 
                 lblStatusBarFileSize.Content = "Instroom ID aanvragen... gereed"
                 lblStatusBarAccesstext.Content = "Verbinden met de website van Vecozo: openen van het bestand met instroom ID " & strID & "..."
@@ -93,6 +94,7 @@ Partial Public Class MainWindow
                     sURL_Vecozo = "https://tst-diensten.vecozo.nl/tst/mp/site/machtigingen/Instromen/aanvragen?InstroomID={1}"
                     sURL_Vecozo = String.Format(sURL_Vecozo, "", strID)
                 End If
+                If bInzien Then sURL_Vecozo = sURL_Vecozo.Substring(0, sURL_Vecozo.IndexOf("/Instromen/"))
 
                 ' Zero-based, so this selects the third tab.
                 tabMachtigingen.SelectedIndex = 2
@@ -385,6 +387,14 @@ Partial Public Class MainWindow
             End If
         End Try
 
+    End Sub
+
+    ''' <summary>
+    ''' 'Machtiging inzien': the same browsers and status texts as ShowWebsite_Aanvragen, on the
+    ''' portal's machtigingen page, without an intake ID.
+    ''' </summary>
+    Private Sub ShowWebsite_Inzien(bDelay As Boolean)
+        ShowWebsite_Aanvragen(bDelay, True)
     End Sub
 
 End Class

@@ -379,7 +379,7 @@ Partial Public Class MainWindow
         ' The setting chooses between the default external browser and the in-app dialog window.
         If OpenInSeparateWindow = True Then
 
-            Dim myProcess As New Diagnostics.Process
+            Dim myProcess As New System.Diagnostics.Process
 
             With myProcess
                 .StartInfo.FileName = GetDefaultBrowser()

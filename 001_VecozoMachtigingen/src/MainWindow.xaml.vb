@@ -12,7 +12,6 @@ Imports System.Reflection.Metadata
 Imports Microsoft.Web.WebView2.Core
 Imports System.Windows.Threading
 
-<Microsoft.VisualBasic.CompilerServices.DesignerGenerated>
 Partial Public Class MainWindow
     Inherits System.Windows.Window
 
@@ -131,97 +130,6 @@ Partial Public Class MainWindow
 #Region " "
 
     Friend WithEvents MyMainWindow As MainWindow
-    Friend WithEvents LayoutRoot As System.Windows.Controls.Grid
-    Friend WithEvents Ribbon As System.Windows.Controls.Ribbon.Ribbon
-    Friend WithEvents RibbonQuickAccessToolBar As System.Windows.Controls.Ribbon.RibbonQuickAccessToolBar
-    Friend WithEvents RibbonApplicationMenu As System.Windows.Controls.Ribbon.RibbonApplicationMenu
-    Friend WithEvents RibbonApplicationMenu_About As System.Windows.Controls.Ribbon.RibbonButton
-    Friend WithEvents RibbonApplicationMenu_Close As System.Windows.Controls.Ribbon.RibbonButton
-    Friend WithEvents RibbonApplicationMenuMenuItem_WebSite_Open As System.Windows.Controls.Ribbon.RibbonApplicationMenuItem
-    Friend WithEvents RibbonApplicationMenuMenuItem_Certificaat As System.Windows.Controls.Ribbon.RibbonApplicationMenuItem
-    Friend WithEvents RibbonApplicationMenuMenuItem_Setting As System.Windows.Controls.Ribbon.RibbonApplicationMenuItem
-    Friend WithEvents RibbonApplicationMenuMenuItem_PDF As System.Windows.Controls.Ribbon.RibbonApplicationMenuItem
-    Friend WithEvents RibbonTab_Start As System.Windows.Controls.Ribbon.RibbonTab
-    Friend WithEvents RibbonTab_Tab_Start_Group_Patient As System.Windows.Controls.Ribbon.RibbonGroup
-    Friend WithEvents RibbonTab_Tab_Start_Group_Patient_Image_Gender As System.Windows.Controls.Image
-    Friend WithEvents lblAanschrijfnaam As System.Windows.Controls.TextBlock
-    Friend WithEvents lblBSN As System.Windows.Controls.TextBlock
-    Friend WithEvents lblBSN_Value As System.Windows.Controls.TextBlock
-    Friend WithEvents lblGeboortedatum As System.Windows.Controls.TextBlock
-    Friend WithEvents lblGeboortedatum_Value As System.Windows.Controls.TextBlock
-    Friend WithEvents lblPatient As System.Windows.Controls.TextBlock
-    Friend WithEvents lblPatientnummer As System.Windows.Controls.TextBlock
-    Friend WithEvents lblPeildatum As System.Windows.Controls.TextBlock
-    Friend WithEvents lblPeildatum_Value As System.Windows.Controls.TextBlock
-    Friend WithEvents lblVerzekeraar As System.Windows.Controls.TextBlock
-    Friend WithEvents lblVerzekeraar_Value As System.Windows.Controls.TextBlock
-    Friend WithEvents cmdExpand As System.Windows.Controls.Ribbon.RibbonButton
-    Friend WithEvents cmdHelp As System.Windows.Controls.Ribbon.RibbonButton
-    Friend WithEvents lblStartUP As System.Windows.Controls.Label
-    Friend WithEvents btnClose As System.Windows.Controls.Button
-    Friend WithEvents StatusBar As System.Windows.Controls.Primitives.StatusBar
-    Friend WithEvents imgStatusbar_CurrentStatus As System.Windows.Controls.Image
-    Friend WithEvents lblStatusBarAccesstext As System.Windows.Controls.Label
-    Friend WithEvents imgStatusbar_BrowserStatus As System.Windows.Controls.Image
-    Friend WithEvents lblStatusBar_Browser As System.Windows.Controls.Label
-    Friend WithEvents lblStatusBarFileSize As System.Windows.Controls.Label
-    Friend WithEvents WaitingProgressBar As System.Windows.Controls.ProgressBar
-    Friend WithEvents tabMachtigingen As System.Windows.Controls.TabControl
-    Friend WithEvents Aanvragen As System.Windows.Controls.TabItem
-    Friend WithEvents imgTab_Aanvragen As System.Windows.Controls.Image
-    Friend WithEvents lblAanvrager As System.Windows.Controls.Label
-    Friend WithEvents cboAanvrager As System.Windows.Controls.ComboBox
-    Friend WithEvents lblBegrotingen_NotAvailable As System.Windows.Controls.Label
-    Friend WithEvents lblBegrotingen_Available As System.Windows.Controls.Label
-    Friend WithEvents DataGridBegrotingen_Available As System.Windows.Controls.DataGrid
-    Friend WithEvents lblType_Machtiging As System.Windows.Controls.Label
-    Friend WithEvents cboType As System.Windows.Controls.ComboBox
-    Friend WithEvents lblBegrotingsItems_NotAvailable As System.Windows.Controls.Label
-    Friend WithEvents txtBegrotingsItems_NotAvailable As System.Windows.Controls.TextBox
-    Friend WithEvents lblBegrotingsItems_Available As System.Windows.Controls.Label
-    Friend WithEvents DataGridBegrotingen_Selected As System.Windows.Controls.DataGrid
-    Friend WithEvents lblBehandelingen_NotAvailable As System.Windows.Controls.Label
-    Friend WithEvents lblBehandelingen_Available As System.Windows.Controls.Label
-    Friend WithEvents DataGridBehandelingen_Available As System.Windows.Controls.DataGrid
-    Friend WithEvents lblBehandelingsItems_NotAvailable As System.Windows.Controls.Label
-    Friend WithEvents txtBehandelingsItems_NotAvailable As System.Windows.Controls.TextBox
-    Friend WithEvents lblBehandelingsItems_Available As System.Windows.Controls.Label
-    Friend WithEvents DataGridBehandelingen_Selected As System.Windows.Controls.DataGrid
-    Friend WithEvents lblBrieven As System.Windows.Controls.Label
-    Friend WithEvents lstBrieven As System.Windows.Controls.ListBox
-    Friend WithEvents BtnLetter As System.Windows.Controls.Button
-    Friend WithEvents lblXRays As System.Windows.Controls.Label
-    Friend WithEvents lstXRays As System.Windows.Controls.ListBox
-    Friend WithEvents btnXray As System.Windows.Controls.Button
-    Friend WithEvents lblPhotos As System.Windows.Controls.Label
-    Friend WithEvents lstPhotos As System.Windows.Controls.ListBox
-    Friend WithEvents btnPhoto As System.Windows.Controls.Button
-    Friend WithEvents lblBestanden As System.Windows.Controls.Label
-    Friend WithEvents lstBestanden As System.Windows.Controls.ListBox
-    Friend WithEvents btnMisc As System.Windows.Controls.Button
-    Friend WithEvents txtInstructionAanvragen As System.Windows.Controls.TextBlock
-    Friend WithEvents btnAanvragen As System.Windows.Controls.Button
-    Friend WithEvents imgUpload As System.Windows.Controls.Image
-    Friend WithEvents lblAanvragen As System.Windows.Controls.Label
-    Friend WithEvents Raadplegen As System.Windows.Controls.TabItem
-    Friend WithEvents imgTab_Raadplegen As System.Windows.Controls.Image
-    Friend WithEvents lvwOperators As System.Windows.Controls.ListView
-    Friend WithEvents btnInzien As System.Windows.Controls.Button
-    Friend WithEvents imgDownload As System.Windows.Controls.Image
-    Friend WithEvents lblInzien As System.Windows.Controls.Label
-    Friend WithEvents Website As System.Windows.Controls.TabItem
-    Friend WithEvents imgTab_Website As System.Windows.Controls.Image
-    Friend WithEvents GridWebsite_Vecozo As System.Windows.Controls.Grid
-    Friend WithEvents WebBrowserVecozoMachtigingen As Microsoft.Web.WebView2.Wpf.WebView2
-    Friend WithEvents WebBrowserVecozoMachtigingenOud As System.Windows.Controls.WebBrowser
-    Friend WithEvents lblClickFirst As System.Windows.Controls.Label
-    Friend WithEvents btnPrevious As System.Windows.Controls.Button
-    Friend WithEvents imgPrevious As System.Windows.Controls.Image
-    Friend WithEvents btnRefreshWebsite As System.Windows.Controls.Button
-    Friend WithEvents imgRefreshWebsite As System.Windows.Controls.Image
-    Friend WithEvents lblRefreshWebsite As System.Windows.Controls.Label
-    Friend WithEvents btnNext As System.Windows.Controls.Button
-    Friend WithEvents imgNext As System.Windows.Controls.Image
 
 #End Region
 

@@ -877,4 +877,20 @@ Namespace MachtigingInstroomServiceWebReference
             End Get
         End Property
     End Class
+    
+    <System.CodeDom.Compiler.GeneratedCodeAttribute("System.Xml", "4.8.4084.0"),  _
+     System.SerializableAttribute(),  _
+     System.Xml.Serialization.XmlTypeAttribute([Namespace]:="http://schemas.vecozo.nl/types/machtigingen/zorgverlener/instroomservice/v1")>  _
+    Public Enum AgbType
+        
+        Praktijk
+        
+        Zorgverlener
+    End Enum
+    
+    <System.CodeDom.Compiler.GeneratedCodeAttribute("System.Web.Services", "4.8.4084.0")>  _
+    Public Delegate Sub IsAliveCompletedEventHandler(ByVal sender As Object, ByVal e As IsAliveCompletedEventArgs)
+    
+    <System.CodeDom.Compiler.GeneratedCodeAttribute("System.Web.Services", "4.8.4084.0")>  _
+    Public Delegate Sub InstromenAanvraagCompletedEventHandler(ByVal sender As Object, ByVal e As InstromenAanvraagCompletedEventArgs)
 End Namespace
