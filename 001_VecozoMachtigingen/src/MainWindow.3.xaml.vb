@@ -249,12 +249,12 @@ Partial Public Class MainWindow
                 ' Production and test runs write to separate value names, so one environment's
                 ' certificate, address and window choice never overwrites the other's.
                 If IsProduction Then
-                    rkApp.SetValue("x509CertificateFriendlyName", X509CertificateFriendlyName)
+                    rkApp.SetValue("x509CertificateIssuerName", X509CertificateFriendlyName)
                     rkApp.SetValue("VecozoMachtigingenAddress_Azure", URLVecozoMachtigingenAddress)
 
                     rkApp.SetValue("OpenInSeparateWindow2", OpenInSeparateWindow)
                 Else
-                    rkApp.SetValue("x509CertificateFriendlyNameTest", X509CertificateFriendlyName)
+                    rkApp.SetValue("x509CertificateIssuerNameTest", X509CertificateFriendlyName)
                     rkApp.SetValue("VecozoMachtigingenAddressTest_Azure", URLVecozoMachtigingenAddress)
 
                     rkApp.SetValue("OpenInSeparateWindowTest2", OpenInSeparateWindow)

@@ -1008,14 +1008,15 @@ StillNotOpen:
                         ' Codes of two characters or fewer after trimming produce no item at all.
                         If strUPT.Trim <> "" Then
                             If strUPT.Trim.Length > 2 Then
-                                ' Codes whose second and third characters are "00" are not listed
-                                ' directly, except the C, P, J and K codes named below. They are
+                                ' Codes whose second and third characters are "00", other than the
+                                ' Q00.. correction codes, are not listed directly, except the C, P,
+                                ' J and K codes named below. They are
                                 ' rewritten through UPT2Code, keeping the first letter, and parked
                                 ' in the Check arrays with their Techniek. A later row of the same
                                 ' treatment whose code equals the rewritten code takes over that
                                 ' Techniek. Whatever is still parked when the treatment ends
                                 ' becomes its own item with Honorarium 0.
-                                If strUPT.Substring(1, 2) = "00" And strUPT.Substring(1, 1) <> "Q" Then
+                                If strUPT.Substring(1, 2) = "00" And strUPT.Substring(0, 1) <> "Q" Then
                                     ' Niet voor patienten met correcties (Q00..) toevoegen aan begrotingslijst
                                     If Not (strUPT.Trim = "C001" Or strUPT.Trim = "C002" Or strUPT.Trim = "C003" Or
                                strUPT.Trim = "P001" Or strUPT.Trim = "P002" Or strUPT.Trim = "P003" Or strUPT.Trim = "P004" Or
@@ -1392,7 +1393,7 @@ StillNotOpen:
                         If strUPT.Trim <> "" Then
                             If strUPT.Trim.Length > 2 Then
                                 ' Same parking rule as in the estimate loop.
-                                If strUPT.Substring(1, 2) = "00" And strUPT.Substring(1, 1) <> "Q" Then
+                                If strUPT.Substring(1, 2) = "00" And strUPT.Substring(0, 1) <> "Q" Then
                                     ' Niet voor patienten met correcties (Q00..) toevoegen aan begrotingslijst
                                     If Not (strUPT.Trim = "C001" Or strUPT.Trim = "C002" Or strUPT.Trim = "C003" Or
                                strUPT.Trim = "P001" Or strUPT.Trim = "P002" Or strUPT.Trim = "P003" Or strUPT.Trim = "P004" Or

@@ -97,7 +97,7 @@ AfsluitenReturnSettings:
 
 		' The typed address is assigned before this check. On failure the address taken at load is
 		' put back.
-		If CBool(Not GetInstroomID("impl12")) Then
+		If GetInstroomID("impl12") = 0 Then
 			Dim strID As String = String.Empty
 
 			URLVecozoMachtigingenAddress = m_strURLVecozoMachtigingenAddress
