@@ -17,19 +17,7 @@ End Class
 ''' One line of a treatment, with the members of BegrotingItem.
 ''' </summary>
 Public Class BehandelingsItem
-    Public Property Machtiging As Boolean
-    Public Property TreatmentID As Long
-    Public Property AgbPraktijk As String
-    Public Property AgbOperator As String
-    Public Property EMail As String
-    Public Property UPT As String
-    Public Property Element As String
-    Public Property Aantal As Integer
-    Public Property Honorarium As Double
-    Public Property Techniek As Double
-    Public Property TreatmentDate As Date
-    Public Property Omschrijving As String
-    Public Property IsWlz As Boolean
+    Inherits BegrotingItem
 
 End Class
 
