@@ -14,7 +14,6 @@ Public NotInheritable Class TestCertificates
     Private ReadOnly _folder As String = Path.Combine(Path.GetTempPath(), "vecozo-certs-" & Guid.NewGuid().ToString("N"))
     Private ReadOnly _configHome As String = Environment.GetEnvironmentVariable("XDG_CONFIG_HOME")
 
-    Public ReadOnly Property Issuer As X509Certificate2
     Public ReadOnly Property PraktijkA As X509Certificate2
     Public ReadOnly Property PraktijkB As X509Certificate2
 
@@ -22,7 +21,6 @@ Public NotInheritable Class TestCertificates
         Directory.CreateDirectory(_folder)
         Environment.SetEnvironmentVariable("XDG_CONFIG_HOME", Path.Combine(_folder, ".config"))
         Run("openssl", "req -x509 -newkey rsa:2048 -nodes -keyout ca.key -out ca.crt -days 30 -subj ""/CN=VECOZO - G2/O=VECOZO""")
-        Issuer = New X509Certificate2(Path.Combine(_folder, "ca.crt"))
         PraktijkA = Make("a", "PRAKTIJK A VECOZO")
         PraktijkB = Make("b", "PRAKTIJK B VECOZO")
     End Sub
