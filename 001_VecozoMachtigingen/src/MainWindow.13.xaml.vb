@@ -273,6 +273,7 @@ Partial Public Class MainWindow
                                     m_bWebView2Loaded = False
 
                                 Else
+                                    WebBrowserVecozoMachtigingen.CoreWebView2.AddHostObjectToScript("external", New HtmlInteropInternalClass())
                                     WebBrowserVecozoMachtigingen.CoreWebView2.Navigate(sURL_Vecozo)
 
                                     lblClickFirst.Content = "Openen van de website van Vecozo......"
