@@ -1,6 +1,6 @@
 ' Stand-in for VECOZO's services, written from the project's callers alone. It answers
 ' - the MachtigingenZorgverlenerInstroomService over SOAP 1.2, as the app's Reference.vb calls it
-'   (IsAlive, InstromenAanvraag), on any path;
+'   (InstromenAanvraag), on any path;
 ' - the XML request that the library's VecozoMachtigingenService.GetResponseXml posts, with a
 '   response as VecozoMachtigingenResponse.FromXmlString reads it.
 ' Each call it handles is printed.
@@ -69,8 +69,6 @@ Public Class StandInServer
                 Dim operation As XElement = root.Element(SoapNs + "Body")?.Elements().FirstOrDefault()
                 Dim name As String = If(action.Success, action.Groups(1).Value, operation?.Name.LocalName)
                 Select Case name
-                    Case "IsAlive"
-                        reply = IsAlive()
                     Case "InstromenAanvraag"
                         reply = InstromenAanvraag(operation)
                     Case Else
@@ -100,13 +98,6 @@ Public Class StandInServer
         context.Response.OutputStream.Write(bytes, 0, bytes.Length)
         context.Response.Close()
     End Sub
-
-    Private Function IsAlive() As XElement
-        Console.WriteLine("IsAlive")
-        Return New XElement(ServiceNs + "IsAliveResponse",
-            New XElement(MessagesNs + "IsAliveAndReady", "true"),
-            New XElement(MessagesNs + "Reason", String.Format("Stand-in op {0}, {1} aanvragen ontvangen", BaseAddress, Interlocked.Read(_lastInstroomId))))
-    End Function
 
     ''' <summary>
     ''' Reads the Machtigingsaanvraag by local names, so the element namespaces may vary.

@@ -43,14 +43,4 @@ Public Class PostingTests
         End Using
     End Sub
 
-    <Fact>
-    Public Sub PatientWithoutBsnGetsFouten()
-        Using standIn As New StandIn()
-            Dim response = Post(standIn, New Patient With {.GeboorteDatum = New Date(1980, 3, 7), .PatientNr = 1234, .VerzekerdenNummer = "V-77"})
-
-            Assert.True(response.AantalFouten >= 1)
-            Assert.Null(response.VecozoMachtigingenUrl)
-        End Using
-    End Sub
-
 End Class

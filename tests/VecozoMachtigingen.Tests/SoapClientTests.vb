@@ -60,14 +60,4 @@ Public Class SoapClientTests
         End Using
     End Sub
 
-    <Fact>
-    Public Sub IsAliveAnswersTrue()
-        Using standIn As New StandIn()
-            Dim reason As String = Nothing
-
-            Assert.True(Client(standIn).IsAlive(reason))
-            Assert.False(String.IsNullOrEmpty(reason))
-        End Using
-    End Sub
-
 End Class

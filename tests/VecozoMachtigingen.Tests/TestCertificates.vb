@@ -7,6 +7,8 @@ Imports Xunit
 ''' Makes, in a home folder of its own, a "VECOZO - G2" issuer and two practice certificates
 ''' signed by it, with their private keys in Mono's key store and the certificates in the current
 ''' user's store "MY" that the retriever opens. Needs openssl and Mono's certmgr.
+''' The keys beside this file (ca.key, a.key, b.key) are fixed: Mono reads some RSA keys back
+''' without their private key, and each of these was checked to read back with it.
 ''' </summary>
 Public NotInheritable Class TestCertificates
     Implements IDisposable
@@ -20,13 +22,16 @@ Public NotInheritable Class TestCertificates
     Public Sub New()
         Directory.CreateDirectory(_folder)
         Environment.SetEnvironmentVariable("XDG_CONFIG_HOME", Path.Combine(_folder, ".config"))
-        Run("openssl", "req -x509 -newkey rsa:2048 -nodes -keyout ca.key -out ca.crt -days 30 -subj ""/CN=VECOZO - G2/O=VECOZO""")
+        For Each key In {"ca.key", "a.key", "b.key"}
+            File.Copy(Path.Combine(AppDomain.CurrentDomain.BaseDirectory, key), Path.Combine(_folder, key))
+        Next
+        Run("openssl", "req -x509 -new -key ca.key -out ca.crt -days 30 -subj ""/CN=VECOZO - G2/O=VECOZO""")
         PraktijkA = Make("a", "PRAKTIJK A VECOZO")
         PraktijkB = Make("b", "PRAKTIJK B VECOZO")
     End Sub
 
     Private Function Make(name As String, commonName As String) As X509Certificate2
-        Run("openssl", $"req -newkey rsa:2048 -nodes -keyout {name}.key -out {name}.csr -subj ""/O=Praktijk/CN={commonName}""")
+        Run("openssl", $"req -new -key {name}.key -out {name}.csr -subj ""/O=Praktijk/CN={commonName}""")
         Run("openssl", $"x509 -req -in {name}.csr -CA ca.crt -CAkey ca.key -CAcreateserial -out {name}.crt -days 30")
         Run("openssl", $"pkcs12 -export -in {name}.crt -inkey {name}.key -out {name}.pfx -passout pass:pw -keypbe PBE-SHA1-3DES -certpbe PBE-SHA1-3DES -macalg sha1")
         Run("certmgr", $"-importKey -c -p pw My {name}.pfx")
