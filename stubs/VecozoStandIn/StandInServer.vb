@@ -112,7 +112,7 @@ Public Class StandInServer
         Dim bsn As String = Child(verzekerde, "BSN")?.Value
         Dim patient As String = If(String.IsNullOrEmpty(bsn), "patientnummer " & Child(verzekerde, "Patientnummer")?.Value, "BSN " & bsn)
         Dim prestaties As Integer = Descendants(aanvraag, "AangevraagdePrestatie")
-        Dim bestanden As Integer = If(Child(aanvraag, "Bestanden") Is Nothing, 0, Descendants(Child(aanvraag, "Bestanden"), "Bestand"))
+        Dim bestanden As Integer = Descendants(aanvraag, "Bestand")
         Dim id As Long = Interlocked.Increment(_lastInstroomId)
         Console.WriteLine("InstromenAanvraag {0}: {1}, {2}, {3} prestaties, {4} bestanden", id, patient, soort, prestaties, bestanden)
 
