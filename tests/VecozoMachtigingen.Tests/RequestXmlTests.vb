@@ -1,3 +1,5 @@
+Imports System.Globalization
+Imports System.Threading
 Imports System.Xml.Linq
 Imports MeldaVik.VecozoMachtigingen.Request
 Imports Xunit
@@ -32,6 +34,16 @@ Public Class RequestXmlTests
     End Sub
 
     <Fact>
+    Public Sub PatientWithoutVerzekerdenNummerGivesAnEmptyAttribute()
+        Dim request As New VecozoMachtigingenRequest()
+        request.Patient.BSN = "999999990"
+
+        Dim verzekerde As XElement = XDocument.Parse(request.ToXmlString()).Root.Element("Verzekerde")
+
+        Assert.Equal("", verzekerde.@VerzekerdenNummer)
+    End Sub
+
+    <Fact>
     Public Sub ItemWithoutTechniekGivesOnlyTheHonorariumInCents()
         Dim prestaties = XElement.Parse("<p>" & Item(0).ToXmlString() & "</p>").Elements().ToList()
 
@@ -51,6 +63,20 @@ Public Class RequestXmlTests
         Assert.Equal("1250", prestaties(0).@Bedrag)
         Assert.Equal("01", prestaties(1).@SoortPrestatie)
         Assert.Equal("4025", prestaties(1).@Bedrag)
+    End Sub
+
+    <Fact>
+    Public Sub BedragIsWholeCentsInADutchCulture()
+        Dim culture As CultureInfo = Thread.CurrentThread.CurrentCulture
+        Thread.CurrentThread.CurrentCulture = New CultureInfo("nl-NL")
+        Try
+            Dim prestaties = XElement.Parse("<p>" & Item(10.126).ToXmlString() & "</p>").Elements().ToList()
+
+            Assert.Equal("1013", prestaties(0).@Bedrag)
+            Assert.Equal("4025", prestaties(1).@Bedrag)
+        Finally
+            Thread.CurrentThread.CurrentCulture = culture
+        End Try
     End Sub
 
     <Fact>
@@ -78,6 +104,18 @@ Public Class RequestXmlTests
         Assert.Equal("3311", element.@uzovi)
         Assert.Equal("2026-01-01", element.@startDatum)
         Assert.Equal("2026-12-31", element.@eindDatum)
+    End Sub
+
+    <Fact>
+    Public Sub PhotoAndXRayKeepTheirTextsIntact()
+        Dim photo As New Photo With {.Photo_Description = "Voor & na ""links""", .Photo_URL = "<foto>.jpg"}
+        Dim xray As New XRay With {.XRay_Description = "Bitewing & OPT"}
+
+        Dim photoElement As XElement = XElement.Parse(photo.ToXmlString())
+
+        Assert.Equal("Voor & na ""links""", photoElement.@Photo_Description)
+        Assert.Equal("<foto>.jpg", photoElement.@Photo_URL)
+        Assert.Equal("Bitewing & OPT", XElement.Parse(xray.ToXmlString()).@XRay_Description)
     End Sub
 
 End Class

@@ -114,7 +114,7 @@ Public Class Patient
             ' unset date gives 0001-01-01.
             .Append(" Geboortedatum=").Append(""""c).Append(Me.GeboorteDatum.ToString("yyyy-MM-dd")).Append(""""c)
             .Append(" Patientnummer=").Append(""""c).Append(Me.PatientNr.ToString).Append(""""c)
-            .Append(" VerzekerdenNummer=").Append(""""c).Append(Me.VerzekerdenNummer.ToString).Append(""""c)
+            .Append(" VerzekerdenNummer=").Append(""""c).Append(Me.VerzekerdenNummer).Append(""""c)
             .Append(" />")
         End With
         Return s.ToString
@@ -200,8 +200,8 @@ Public Class BegrotingItem
                 .Append(" SoortPrestatie=").Append(""""c).Append("02").Append(""""c)
                 .Append(" Declaratiecode =").Append(""""c).Append("").Append(""""c)
                 .Append(" Aantal=").Append(""""c).Append(Me.Aantal.ToString).Append(""""c)
-                ' Bedrag is the amount times 100, so Techniek 12.5 gives "1250".
-                .Append(" Bedrag=").Append(""""c).Append((Me.Techniek * 100).ToString).Append(""""c)
+                ' Bedrag is the amount in whole cents, so Techniek 12.5 gives "1250".
+                .Append(" Bedrag=").Append(""""c).Append(CLng(Me.Techniek * 100).ToString).Append(""""c)
                 .Append(" Eenheid=").Append(""""c).Append("").Append(""""c)
                 .Append(" Zorgtrajectnummer=").Append(""""c).Append("").Append(""""c)
                 .Append(" BeoordelingscriteriaPrestatieXML=").Append(""""c).Append("").Append(""""c)
@@ -215,7 +215,7 @@ Public Class BegrotingItem
             .Append(" SoortPrestatie=").Append(""""c).Append("01").Append(""""c)
             .Append(" Declaratiecode =").Append(""""c).Append("").Append(""""c)
             .Append(" Aantal=").Append(""""c).Append(Me.Aantal.ToString).Append(""""c)
-            .Append(" Bedrag=").Append(""""c).Append((Me.Honorarium * 100).ToString).Append(""""c)
+            .Append(" Bedrag=").Append(""""c).Append(CLng(Me.Honorarium * 100).ToString).Append(""""c)
             .Append(" Eenheid=").Append(""""c).Append("").Append(""""c)
             .Append(" Zorgtrajectnummer=").Append(""""c).Append("").Append(""""c)
             .Append(" BeoordelingscriteriaPrestatieXML=").Append(""""c).Append("").Append(""""c)

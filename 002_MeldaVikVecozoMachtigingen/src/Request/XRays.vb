@@ -25,12 +25,12 @@ Public Class Photo
         Dim s As New StringBuilder
         With s
             .Append("<photo")
-            ' Integer IDs are appended as decimal text, and a string property left as Nothing
-            ' gives an empty attribute.
+            ' Integer IDs are appended as decimal text, string properties are escaped for the
+            ' attribute, and one left as Nothing gives an empty attribute.
             .Append(" Patient_ID=").Append(""""c).Append(Me.Patient_ID).Append(""""c)
-            .Append(" Photo_Description=").Append(""""c).Append(Me.Photo_Description).Append(""""c)
-            .Append(" Photo_URL=").Append(""""c).Append(Me.Photo_URL).Append(""""c)
-            .Append(" Photo_URL_FullPath=").Append(""""c).Append(Me.Photo_URL_FullPath).Append(""""c)
+            .Append(" Photo_Description=").Append(""""c).Append(System.Security.SecurityElement.Escape(Me.Photo_Description)).Append(""""c)
+            .Append(" Photo_URL=").Append(""""c).Append(System.Security.SecurityElement.Escape(Me.Photo_URL)).Append(""""c)
+            .Append(" Photo_URL_FullPath=").Append(""""c).Append(System.Security.SecurityElement.Escape(Me.Photo_URL_FullPath)).Append(""""c)
             .Append(" Photo_ID=").Append(""""c).Append(Me.Photo_ID).Append(""""c)
             .Append(" />")
         End With
@@ -59,9 +59,9 @@ Public Class XRay
         With s
             .Append("<xray")
             .Append(" Patient_ID=").Append(""""c).Append(Me.Patient_ID).Append(""""c)
-            .Append(" XRay_Description=").Append(""""c).Append(Me.XRay_Description).Append(""""c)
-            .Append(" XRay_URL=").Append(""""c).Append(Me.XRay_URL).Append(""""c)
-            .Append(" XRay_URL_FullPath=").Append(""""c).Append(Me.XRay_URL_FullPath).Append(""""c)
+            .Append(" XRay_Description=").Append(""""c).Append(System.Security.SecurityElement.Escape(Me.XRay_Description)).Append(""""c)
+            .Append(" XRay_URL=").Append(""""c).Append(System.Security.SecurityElement.Escape(Me.XRay_URL)).Append(""""c)
+            .Append(" XRay_URL_FullPath=").Append(""""c).Append(System.Security.SecurityElement.Escape(Me.XRay_URL_FullPath)).Append(""""c)
             .Append(" XRay_ID=").Append(""""c).Append(Me.XRay_ID).Append(""""c)
             .Append(" />")
         End With
