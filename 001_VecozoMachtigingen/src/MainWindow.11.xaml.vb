@@ -76,7 +76,7 @@ Partial Public Class MainWindow
                 If Dir(path) <> "" Then
                     File.Delete(path)
                 End If
-                For Each OneFile In CurrentBestanden
+                For Each OneFile In CurrentBestanden.ToList()
                     If OneFile.Bestand_URL_FullPath = path Then CurrentBestanden.Remove(OneFile)
                 Next
             Catch ex As Exception

@@ -158,6 +158,7 @@ Partial Public Class MainWindow
                                     Else
                                         lblStatusBar_Browser.Content = "Browser Edge"
                                         imgStatusbar_BrowserStatus.Source = New BitmapImage(New Uri("Images/edge_" & m_strExtraSmallImageSource & ".png", UriKind.Relative))
+                                        imgStatusbar_BrowserStatus.Visibility = Visibility.Visible
                                     End If
                                 End If
 

@@ -261,6 +261,7 @@ Partial Public Class MainWindow
 
 
                 End If
+                rkApp.Close()
 
             End If
             Try
@@ -387,7 +388,11 @@ Partial Public Class MainWindow
 
             End With
 
-            myProcess.Start()
+            Try
+                myProcess.Start()
+            Catch ex As Exception
+                MsgBox("De browser kan niet worden geopend:" & Environment.NewLine & Environment.NewLine & ex.Message, vbInformation + vbOKOnly + vbMsgBoxSetForeground, "MeldaVik")
+            End Try
 
         Else
 

@@ -126,6 +126,7 @@ Partial Public Class MainWindow
             Me.lblStartUP.Content = "Patiëntgegevens opvragen... niet geslaagd."
         End Try
 
+        Dim reader As OleDbDataReader = Nothing
         Try
             Me.lblStatusBarAccesstext.Content = "Database openen... stap 2"
 
@@ -136,12 +137,11 @@ Partial Public Class MainWindow
             ' Double and throws OverflowException for IDs beyond Int32, which the outer handler
             ' catches.
             cmd.Parameters.AddWithValue("@Patient_ID", CInt(Val(strPatient_ID)))
-            Dim reader As OleDbDataReader
 
             Me.lblStatusBarAccesstext.Content = "Database openen... stap connectie"
             ' For SQL Server the open is retried. Each OleDbException closes the connection and
             ' loops again. The fourth failure (result = 4) gives up and jumps to StillNotOpen with
-            ' the connection closed; success jumps there as well.
+            ' the connection closed; success and any other error jump there as well.
             If IsSQLServer Then
                 Dim result As Int32 = 0
                 Do
@@ -167,6 +167,7 @@ Partial Public Class MainWindow
                         Continue Do
                     Catch ex As Exception
                         MsgBox("De MeldaVik database kan niet worden geopend." + Environment.NewLine + ex.Message, vbQuestion + vbMsgBoxSetForeground, "MeldaVik")
+                        GoTo StillNotOpen
                     End Try
                 Loop
             End If
@@ -410,8 +411,9 @@ StillNotOpen:
                                 strPakketcodeZF = Replace(strPakketcodeZF, "~", " ")
                                 ' For Wlz the number comes from the NR. field of the same remark
                                 ' line, cut at the first comma, so "NR. 123456, ..." gives
-                                ' "123456". Other insurers keep the InsuranceNumber column.
-                                If bIsWlz Then
+                                ' "123456". Other insurers, and a line without NR., keep the
+                                ' InsuranceNumber column.
+                                If bIsWlz AndAlso strRegel.ToUpper.Contains("NR.") Then
                                     iPos = strRegel.ToUpper.IndexOf("NR.")
                                     strVerzekeringsNummer = strRegel.Substring(iPos + 4).Trim
                                     iPos = strVerzekeringsNummer.IndexOf(",")
@@ -445,7 +447,7 @@ StillNotOpen:
                                     .StartDatum = Date.Today,
                                     .Type = "",
                                     .Verzekeringsnummer = strVerzekeringsNummer,
-                                    .Uzovi = strRegel.Substring(iPos + 7, 4)
+                                    .Uzovi = strUzoviaNHG
                                 })
                                 End If
 
@@ -576,6 +578,7 @@ StillNotOpen:
                         End If
 
                     End While
+                    reader.Close()
                     ' ItemsSource is replaced only when something was found, while CurrentLetters
                     ' is always replaced, empty or not.
                     If listCurrentLetters.Count Then
@@ -650,6 +653,7 @@ StillNotOpen:
                         End If
 
                     End While
+                    reader.Close()
                     If listCurrentXRays.Count Then
                         Me.lstXRays.ItemsSource = listCurrentXRays
                     End If
@@ -714,6 +718,7 @@ StillNotOpen:
                         End If
 
                     End While
+                    reader.Close()
                     If listCurrentPhotos.Count Then
                         Me.lstPhotos.ItemsSource = listCurrentPhotos
                     End If
@@ -795,6 +800,7 @@ StillNotOpen:
                             Me.cboAanvrager.Items.Add(lbiOperator)
                         End If
                     End While
+                    reader.Close()
                     ' Always starts on the placeholder, so after loading the status bar asks for
                     ' an operator.
                     Me.cboAanvrager.SelectedIndex = 0
@@ -1583,11 +1589,14 @@ StillNotOpen:
         Catch ex As OleDbException
             MsgBox("ResetData_Patient OleDbException fout 2:" + Environment.NewLine + Environment.NewLine + ex.Message,
                 vbInformation + vbMsgBoxSetForeground, "MeldaVik")
+            strErrorHandled = "ErrorHandled"
         Catch ex As Exception
             MsgBox("ResetData_Patient fout 2:" + Environment.NewLine + Environment.NewLine + ex.Message,
                 vbInformation + vbMsgBoxSetForeground, "MeldaVik")
             Me.lblStartUP.Content = "Patiëntgegevens opvragen... niet geslaagd."
+            strErrorHandled = "ErrorHandled"
         Finally
+            If reader IsNot Nothing Then reader.Close()
             ' Runs on every path out of the Try, including the not-found Exit Sub.
             WaitingProgressBar.Visibility = Visibility.Hidden
             WaitingProgressBar.Width = "0"

@@ -43,7 +43,9 @@ Partial Public Class MainWindow
         Try
             ' The per-user UserChoice ProgId for .htm files is tried first. A missing key throws
             ' here and leads to the HTTP fallback below.
-            Dim strProgId As String = CStr(Registry.CurrentUser.OpenSubKey("Software\Microsoft\Windows\CurrentVersion\Explorer\FileExts\.htm\UserChoice", False).GetValue("ProgId"))
+            Dim userChoiceKey As RegistryKey = Registry.CurrentUser.OpenSubKey("Software\Microsoft\Windows\CurrentVersion\Explorer\FileExts\.htm\UserChoice", False)
+            Dim strProgId As String = CStr(userChoiceKey.GetValue("ProgId"))
+            userChoiceKey.Close()
             regKey = Registry.ClassesRoot.OpenSubKey(strProgId & "\shell\open\command", False)
             strBrowser = regKey.GetValue(Nothing).ToString().ToLower().Replace(strQuote, "")
             ' Drops arguments after the executable, e.g. c:\apps\browser.exe -- %1 becomes
@@ -80,7 +82,11 @@ Partial Public Class MainWindow
             Dim objProcess As New System.Diagnostics.Process()
             objProcess.StartInfo.FileName = GetDefaultBrowser()
             objProcess.StartInfo.Arguments = "http://www.vecozo.nl"
-            objProcess.Start()
+            Try
+                objProcess.Start()
+            Catch ex As Exception
+                MsgBox("De browser kan niet worden geopend:" & Environment.NewLine & Environment.NewLine & ex.Message, vbInformation + vbOKOnly + vbMsgBoxSetForeground, "MeldaVik")
+            End Try
         Else
             Dim windowWebSiteVecozo As New windowWebSiteVecozo()
             windowWebSiteVecozo.ShowDialog()

@@ -407,16 +407,15 @@ Partial Public Class MainWindow
                 Dim bl As Boolean = False
                 Dim sURLImage As String = String.Empty
 
-                ' InStr matches anywhere in the upper-cased name, not only the extension, and the
-                ' branches are tried in order. ".DOC" also catches ".DOCX", and a name like
-                ' "scan.pdf.jpg" gets the PDF icon instead of an image preview.
-                If InStr(sShortName.ToUpper, ".DOC") <> 0 Or InStr(sShortName.ToUpper, ".DOCX") <> 0 Then
+                ' Only the extension decides the type, so a name like "scan.pdf.jpg" gets an
+                ' image preview.
+                If IO.Path.GetExtension(sShortName).ToUpper = ".DOC" Or IO.Path.GetExtension(sShortName).ToUpper = ".DOCX" Then
                     bl = True
                     sURLImage = "/VecozoMachtigingen;component/Images/Word_365_" + m_strExtraLargeImageSource + ".png"
-                ElseIf InStr(sShortName.ToUpper, ".PDF") <> 0 Then
+                ElseIf IO.Path.GetExtension(sShortName).ToUpper = ".PDF" Then
                     bl = True
                     sURLImage = "/VecozoMachtigingen;component/Images/PDF_" + m_strExtraLargeImageSource + ".png"
-                ElseIf InStr(sShortName.ToUpper, ".TIFF") <> 0 Or InStr(sShortName.ToUpper, ".JPG") <> 0 Or InStr(sShortName.ToUpper, ".PNG") <> 0 Then
+                ElseIf IO.Path.GetExtension(sShortName).ToUpper = ".TIFF" Or IO.Path.GetExtension(sShortName).ToUpper = ".JPG" Or IO.Path.GetExtension(sShortName).ToUpper = ".PNG" Then
                     bl = True
                     ' An image file is its own preview. Only letter and misc entries store
                     ' sURLImage; X-ray and photo entries do not.

@@ -428,7 +428,7 @@ Module VecozoMachtigingenModule
             If lCountSurfaces \ 10000 = 8 Then
                 sResult = " CU" + sResult
             ElseIf (lCountSurfaces \ 10000) Mod 10 = 9 Then
-                sResult = sResult + "CV" + sResult
+                sResult = " CV" + sResult
             ElseIf ((lCountSurfaces \ 1000) Mod 10) = 5 Then
                 If lTariffPrivate_ID = 32761 Then
                     sResult = sResult & "A"
@@ -557,7 +557,7 @@ Module VecozoMachtigingenModule
 
         Try
             'Bepaling van de database naam, nodig om de Connectionstring te maken (Access en SQL Server.
-            If My.Computer.Registry.CurrentUser.OpenSubKey(RegistryPath & "StartUp").GetValue("DatabaseNameAndDirectory") IsNot Nothing Then
+            If My.Computer.Registry.CurrentUser.OpenSubKey(RegistryPath & "StartUp")?.GetValue("DatabaseNameAndDirectory") IsNot Nothing Then
                 If InStr(My.Computer.Registry.CurrentUser.OpenSubKey(RegistryPath & "Startup").GetValue("DatabaseNameAndDirectory").ToString(), ".accdb") <> 0 Then
                     CurrentConnection = "Provider=Microsoft.ACE.OLEDB.12.0;User Id=admin;Password=;Data Source=" & My.Computer.Registry.CurrentUser.OpenSubKey(RegistryPath & "Startup").GetValue("DatabaseNameAndDirectory").ToString()
                 ElseIf InStr(My.Computer.Registry.CurrentUser.OpenSubKey(RegistryPath & "Startup").GetValue("DatabaseNameAndDirectory").ToString(), ".mdf") <> 0 Then

@@ -28,7 +28,7 @@ Public Class windowSettings
 
 	''' <summary>
 	''' Yes tests and saves, and keeps the window open if the test fails. Cancel keeps it open. No
-	''' discards the edit by restoring the address taken at load.
+	''' discards the edit by putting the current address back in the text box.
 	''' </summary>
 	Private Sub windowSettings_Closing(sender As System.Object, e As System.ComponentModel.CancelEventArgs) Handles Me.Closing
 		Dim rslt As MsgBoxResult
@@ -48,7 +48,7 @@ Public Class windowSettings
 			End If
 
 			_IsDirty = False
-			URLVecozoMachtigingenAddress = m_strURLVecozoMachtigingenAddress
+			txtURLVecozoMachtigingenAddress.Text = URLVecozoMachtigingenAddress
 		End If
 	End Sub
 
@@ -68,7 +68,7 @@ Public Class windowSettings
 			Else
 				' Cleared before Me.Close so the Closing handler does not ask a second time.
 				_IsDirty = False
-				URLVecozoMachtigingenAddress = m_strURLVecozoMachtigingenAddress
+				txtURLVecozoMachtigingenAddress.Text = URLVecozoMachtigingenAddress
 			End If
 		End If
 
