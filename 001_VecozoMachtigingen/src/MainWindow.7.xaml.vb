@@ -409,13 +409,14 @@ Partial Public Class MainWindow
 
                 ' Only the extension decides the type, so a name like "scan.pdf.jpg" gets an
                 ' image preview.
-                If IO.Path.GetExtension(sShortName).ToUpper = ".DOC" Or IO.Path.GetExtension(sShortName).ToUpper = ".DOCX" Then
+                Dim sExtension As String = IO.Path.GetExtension(sShortName).ToUpper
+                If sExtension = ".DOC" Or sExtension = ".DOCX" Then
                     bl = True
                     sURLImage = "/VecozoMachtigingen;component/Images/Word_365_" + m_strExtraLargeImageSource + ".png"
-                ElseIf IO.Path.GetExtension(sShortName).ToUpper = ".PDF" Then
+                ElseIf sExtension = ".PDF" Then
                     bl = True
                     sURLImage = "/VecozoMachtigingen;component/Images/PDF_" + m_strExtraLargeImageSource + ".png"
-                ElseIf IO.Path.GetExtension(sShortName).ToUpper = ".TIFF" Or IO.Path.GetExtension(sShortName).ToUpper = ".JPG" Or IO.Path.GetExtension(sShortName).ToUpper = ".PNG" Then
+                ElseIf sExtension = ".TIFF" Or sExtension = ".JPG" Or sExtension = ".PNG" Then
                     bl = True
                     ' An image file is its own preview. Only letter and misc entries store
                     ' sURLImage; X-ray and photo entries do not.
