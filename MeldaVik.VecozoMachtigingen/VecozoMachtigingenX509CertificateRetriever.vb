@@ -43,7 +43,7 @@ Public Class VecozoMachtigingenX509CertificateRetriever
         Try
             ' This flag is True once a certificate has been accepted. Every later search step runs
             ' only while it is False.
-            Dim BlnVecozoCertificaatNietGevonden As Boolean = False
+            Dim BlnVecozoCertificaatGevonden As Boolean = False
             Dim intStartIdx1 As Int32 = 0
             Dim intEindIdx1 As Int32 = 0
             Dim strOrganisatieNaam1 As String = String.Empty
@@ -149,12 +149,12 @@ Public Class VecozoMachtigingenX509CertificateRetriever
                                 ' label, including the date from ToLongDateString in the current
                                 ' culture. An empty configured ID accepts the first candidate.
                                 If _VecozoCertificaatID = strOrganisatieNaam1 Or _VecozoCertificaatID = "" Then
-                                    BlnVecozoCertificaatNietGevonden = True
+                                    BlnVecozoCertificaatGevonden = True
                                 End If
                             Else
-                                BlnVecozoCertificaatNietGevonden = True
+                                BlnVecozoCertificaatGevonden = True
                             End If
-                            If BlnVecozoCertificaatNietGevonden Then
+                            If BlnVecozoCertificaatGevonden Then
                                 Exit Do
                             End If
                         End If
@@ -164,7 +164,7 @@ Public Class VecozoMachtigingenX509CertificateRetriever
             End If
 
             ' The G3 search repeats the G4 rules, with G3 in the label.
-            If BlnVecozoCertificaatNietGevonden = False Then
+            If BlnVecozoCertificaatGevonden = False Then
 
                 If _IsProductieOmgeving Then
                     x509Certificate2Collection = _store.Certificates.Find(X509FindType.FindByIssuerName, "VECOZO - G3", True)
@@ -238,12 +238,12 @@ Public Class VecozoMachtigingenX509CertificateRetriever
                             If strOrganisatieNaam1.IndexOf("VECOZO") > -1 Then
                                 If _ForceVecozoCertificaatID = True Then
                                     If _VecozoCertificaatID = strOrganisatieNaam1 Or _VecozoCertificaatID = "" Then
-                                        BlnVecozoCertificaatNietGevonden = True
+                                        BlnVecozoCertificaatGevonden = True
                                     End If
                                 Else
-                                    BlnVecozoCertificaatNietGevonden = True
+                                    BlnVecozoCertificaatGevonden = True
                                 End If
-                                If BlnVecozoCertificaatNietGevonden Then
+                                If BlnVecozoCertificaatGevonden Then
                                     Exit Do
                                 End If
                             End If
@@ -255,7 +255,7 @@ Public Class VecozoMachtigingenX509CertificateRetriever
 
             ' G2 labels carry neither the ID nor the expiry date. A forced ID for a G2 certificate
             ' is therefore just the O= part plus the suffix.
-            If BlnVecozoCertificaatNietGevonden = False Then
+            If BlnVecozoCertificaatGevonden = False Then
                 If _IsProductieOmgeving Then
                     x509Certificate2Collection = _store.Certificates.Find(X509FindType.FindByIssuerName, "VECOZO - G2", True)
                 Else
@@ -321,12 +321,12 @@ Public Class VecozoMachtigingenX509CertificateRetriever
                             If strOrganisatieNaam1.IndexOf("VECOZO") > -1 Then
                                 If _ForceVecozoCertificaatID = True Then
                                     If _VecozoCertificaatID = strOrganisatieNaam1 Or _VecozoCertificaatID = "" Then
-                                        BlnVecozoCertificaatNietGevonden = True
+                                        BlnVecozoCertificaatGevonden = True
                                     End If
                                 Else
-                                    BlnVecozoCertificaatNietGevonden = True
+                                    BlnVecozoCertificaatGevonden = True
                                 End If
-                                If BlnVecozoCertificaatNietGevonden Then
+                                If BlnVecozoCertificaatGevonden Then
                                     Exit Do
                                 End If
                             End If
@@ -339,7 +339,7 @@ Public Class VecozoMachtigingenX509CertificateRetriever
             ' This fallback ignores the production flag, the private-key check and the forced ID.
             ' It takes the first certificate whose subject contains "SOAP" (case-sensitive) and
             ' "QUAVELIN" but not "TEST".
-            If BlnVecozoCertificaatNietGevonden = False Then
+            If BlnVecozoCertificaatGevonden = False Then
                 x509Certificate2Collection = _store.Certificates.Find(X509FindType.FindByIssuerName, "Vecozo", True)
                 If x509Certificate2Collection.Count > 0 Then
                     Dim x509Certificate2Enumerator As X509Certificate2Enumerator = x509Certificate2Collection.GetEnumerator
@@ -353,7 +353,7 @@ Public Class VecozoMachtigingenX509CertificateRetriever
                                     If intEindIdx1 > -1 Then
                                         strOrganisatieNaam1 = strOrganisatieNaam1.Substring(0, intEindIdx1)
                                     End If
-                                    BlnVecozoCertificaatNietGevonden = True
+                                    BlnVecozoCertificaatGevonden = True
                                     Exit Do
                                 End If
                             End If
@@ -364,7 +364,7 @@ Public Class VecozoMachtigingenX509CertificateRetriever
 
             ' From here on validOnly is False, so expired or untrusted certificates are also
             ' considered.
-            If BlnVecozoCertificaatNietGevonden = False Then
+            If BlnVecozoCertificaatGevonden = False Then
                 x509Certificate2Collection = _store.Certificates.Find(X509FindType.FindByIssuerName, "VECOZO - G2", False)
                 If x509Certificate2Collection.Count > 0 Then
                     Dim x509Certificate2Enumerator As X509Certificate2Enumerator = x509Certificate2Collection.GetEnumerator
@@ -383,12 +383,12 @@ Public Class VecozoMachtigingenX509CertificateRetriever
                                 If strOrganisatieNaam1.IndexOf("VECOZO") > -1 Then
                                     If _ForceVecozoCertificaatID = True Then
                                         If _VecozoCertificaatID = strOrganisatieNaam1 Or _VecozoCertificaatID = "" Then
-                                            BlnVecozoCertificaatNietGevonden = True
+                                            BlnVecozoCertificaatGevonden = True
                                         End If
                                     Else
-                                        BlnVecozoCertificaatNietGevonden = True
+                                        BlnVecozoCertificaatGevonden = True
                                     End If
-                                    If BlnVecozoCertificaatNietGevonden Then
+                                    If BlnVecozoCertificaatGevonden Then
                                         Exit Do
                                     End If
                                 End If
@@ -399,7 +399,7 @@ Public Class VecozoMachtigingenX509CertificateRetriever
 
                 ' This is a second pass over the same unfiltered G2 collection. It accepts any
                 ' subject containing "QUAVELIN", without the VECOZO or ID check.
-                If BlnVecozoCertificaatNietGevonden = False Then
+                If BlnVecozoCertificaatGevonden = False Then
                     x509Certificate2Collection = _store.Certificates.Find(X509FindType.FindByIssuerName, "VECOZO - G2", False)
                     If x509Certificate2Collection.Count > 0 Then
                         Dim x509Certificate2Enumerator As X509Certificate2Enumerator = x509Certificate2Collection.GetEnumerator
@@ -412,7 +412,7 @@ Public Class VecozoMachtigingenX509CertificateRetriever
                                     If intEindIdx1 > -1 Then
                                         strOrganisatieNaam1 = strOrganisatieNaam1.Substring(0, intEindIdx1)
                                     End If
-                                    BlnVecozoCertificaatNietGevonden = True
+                                    BlnVecozoCertificaatGevonden = True
                                     Exit Do
                                 End If
                             End If
@@ -422,7 +422,7 @@ Public Class VecozoMachtigingenX509CertificateRetriever
 
                 ' These are the same rules as the earlier "Vecozo" fallback, but a private key is
                 ' required and invalid certificates are included.
-                If BlnVecozoCertificaatNietGevonden = False Then
+                If BlnVecozoCertificaatGevonden = False Then
                     x509Certificate2Collection = _store.Certificates.Find(X509FindType.FindByIssuerName, "Vecozo", False)
                     If x509Certificate2Collection.Count > 0 Then
                         Dim x509Certificate2Enumerator As X509Certificate2Enumerator = x509Certificate2Collection.GetEnumerator
@@ -437,7 +437,7 @@ Public Class VecozoMachtigingenX509CertificateRetriever
                                             If intEindIdx1 > -1 Then
                                                 strOrganisatieNaam1 = strOrganisatieNaam1.Substring(0, intEindIdx1)
                                             End If
-                                            BlnVecozoCertificaatNietGevonden = True
+                                            BlnVecozoCertificaatGevonden = True
                                             Exit Do
                                         End If
                                     End If
@@ -447,7 +447,7 @@ Public Class VecozoMachtigingenX509CertificateRetriever
                     End If
                 End If
             End If
-            If BlnVecozoCertificaatNietGevonden = False Then
+            If BlnVecozoCertificaatGevonden = False Then
                 Dim strMelding As String = "Het certificaat kan niet worden geopend."
 
                 Dim Resultaat1 As MsgBoxResult = MsgBox(strMelding, MsgBoxStyle.Information + MsgBoxStyle.MsgBoxSetForeground, "MeldaVik")

@@ -36,21 +36,21 @@ Partial Public Class MainWindow
                 ' to the posted body.
                 Dim encoding As New Text.UTF8Encoding(True)
                 Dim thebytes As Byte() = encoding.GetBytes(postdata)
-                Dim thedata As System.Net.HttpWebRequest = System.Net.HttpWebRequest.Create(URLVecozoMachtigingenBase & pdfmaker)
-                thedata.Method = "POST"
-                thedata.ContentType = "application/x-www-form-urlencoded"
+                Dim therequest As System.Net.HttpWebRequest = System.Net.HttpWebRequest.Create(URLVecozoMachtigingenBase & pdfmaker)
+                therequest.Method = "POST"
+                therequest.ContentType = "application/x-www-form-urlencoded"
                 If Not GetVecozoMachtigingenCertificates() Is Nothing Then
-                    thedata.ClientCertificates.Add(GetVecozoMachtigingenCertificates())
+                    therequest.ClientCertificates.Add(GetVecozoMachtigingenCertificates())
                     ' ContentLength must be set before GetRequestStream is called.
-                    thedata.ContentLength = thebytes.Length
+                    therequest.ContentLength = thebytes.Length
 
-                    Dim thestream As IO.Stream = thedata.GetRequestStream
+                    Dim thestream As IO.Stream = therequest.GetRequestStream
                     thestream.Write(thebytes, 0, thebytes.Length)
                     thestream.Close()
 
                     ' A non-success HTTP status throws a WebException here, which the outer Catch
                     ' reports.
-                    Dim theresult As IO.Stream = thedata.GetResponse.GetResponseStream()
+                    Dim theresult As IO.Stream = therequest.GetResponse.GetResponseStream()
                     Dim PDF_File_Name As String
 
                     Dim newpath As DirectoryInfo = Nothing

@@ -88,8 +88,8 @@ Partial Public Class MainWindow
                 MsgBox("De browser kan niet worden geopend:" & Environment.NewLine & Environment.NewLine & ex.Message, vbInformation + vbOKOnly + vbMsgBoxSetForeground, "MeldaVik")
             End Try
         Else
-            Dim windowWebSiteVecozo As New windowWebSiteVecozo()
-            windowWebSiteVecozo.ShowDialog()
+            Dim mywindowWebSiteVecozo As New windowWebSiteVecozo()
+            mywindowWebSiteVecozo.ShowDialog()
         End If
     End Sub
 

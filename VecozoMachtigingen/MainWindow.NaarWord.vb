@@ -28,7 +28,7 @@ Partial Public Class MainWindow
             Dim iRow As Integer = 0
             Dim iMaxLength As Integer = 0
             Dim cvsHistorie As New CollectionViewSource
-            Dim iCountWords As Integer = 0
+            Dim iColumn As Integer = 0
             Dim iNewTableWidth As Single = 0.0
             Dim iColumnWidth As Single = 0.0
             strStatus = "Starten met openen van Word..."
@@ -94,7 +94,7 @@ Partial Public Class MainWindow
             ' pages.
             tblHeader.Rows(1).HeadingFormat = True
 
-            iCountWords = 0
+            iColumn = 0
             tblHeader.Cell(1, 1).Range.Font.Size = 8
             tblHeader.Cell(1, 1).Range.Font.Italic = 0
             tblHeader.Cell(1, 1).Range.Font.Bold = True
@@ -105,9 +105,9 @@ Partial Public Class MainWindow
             ' The single header column is stretched to the full text width.
             tblHeader.Columns(1).Width = iNewTableWidth
 
-            ' counter keeps the expected total for the "done / total" display. iUPTCounter is
+            ' iUPTTotal keeps the expected total for the "done / total" display. iUPTCounter is
             ' reused as the running count from 0.
-            Dim counter As Integer = iUPTCounter
+            Dim iUPTTotal As Integer = iUPTCounter
             iUPTCounter = 0
             For Each rBehandeling As Request.Behandeling In CurrentBehandelingen
                 If rBehandeling.IsChecked Then
@@ -131,7 +131,7 @@ Partial Public Class MainWindow
 
                     tblBehandeling.Rows(1).HeadingFormat = True
 
-                    iCountWords = 0
+                    iColumn = 0
 
                     'kolom 1
                     strHeader = "Behandeldatum"
@@ -152,7 +152,7 @@ Partial Public Class MainWindow
                     tblBehandeling.Cell(2, 1).Range.Text = strHeader
 
                     'kolom 2
-                    iCountWords = 1
+                    iColumn = 1
                     strHeader = "Behandelaar"
                     tblBehandeling.Cell(1, 2).Range.Font.Size = 8
                     tblBehandeling.Cell(1, 2).Range.Font.Bold = 0
@@ -218,60 +218,60 @@ Partial Public Class MainWindow
                         .Rows(1).HeadingFormat = True
 
                         iRow += 1
-                        iCountWords = 1
+                        iColumn = 1
 
                         'kolom 1
-                        .Cell(iRow, iCountWords).Range.Font.Size = 8
-                        .Cell(iRow, iCountWords).Range.Font.Bold = 0
-                        .Cell(iRow, iCountWords).Range.Orientation = Microsoft.Office.Interop.Word.WdTextOrientation.wdTextOrientationHorizontal
-                        .Cell(iRow, iCountWords).Range.ParagraphFormat.Alignment = Microsoft.Office.Interop.Word.WdParagraphAlignment.wdAlignParagraphCenter
-                        .Cell(iRow, iCountWords).Range.Font.ColorIndex = Microsoft.Office.Interop.Word.WdColorIndex.wdGray50
-                        .Cell(iRow, iCountWords).Range.FitTextWidth = True
-                        .Cell(iRow, iCountWords).Range.Text = "Behandeldatum"
+                        .Cell(iRow, iColumn).Range.Font.Size = 8
+                        .Cell(iRow, iColumn).Range.Font.Bold = 0
+                        .Cell(iRow, iColumn).Range.Orientation = Microsoft.Office.Interop.Word.WdTextOrientation.wdTextOrientationHorizontal
+                        .Cell(iRow, iColumn).Range.ParagraphFormat.Alignment = Microsoft.Office.Interop.Word.WdParagraphAlignment.wdAlignParagraphCenter
+                        .Cell(iRow, iColumn).Range.Font.ColorIndex = Microsoft.Office.Interop.Word.WdColorIndex.wdGray50
+                        .Cell(iRow, iColumn).Range.FitTextWidth = True
+                        .Cell(iRow, iColumn).Range.Text = "Behandeldatum"
 
                         'kolom 2
-                        iCountWords += 1
+                        iColumn += 1
                         strHeader = "Aantal"
-                        .Cell(iRow, iCountWords).Range.Font.Size = 8
-                        .Cell(iRow, iCountWords).Range.Font.Bold = 0
-                        .Cell(iRow, iCountWords).Range.Orientation = Microsoft.Office.Interop.Word.WdTextOrientation.wdTextOrientationHorizontal
-                        .Cell(iRow, iCountWords).Range.ParagraphFormat.Alignment = Microsoft.Office.Interop.Word.WdParagraphAlignment.wdAlignParagraphCenter
-                        .Cell(iRow, iCountWords).Range.Font.ColorIndex = Microsoft.Office.Interop.Word.WdColorIndex.wdGray50
-                        .Cell(iRow, iCountWords).Range.FitTextWidth = True
-                        .Cell(iRow, iCountWords).Range.Text = strHeader
+                        .Cell(iRow, iColumn).Range.Font.Size = 8
+                        .Cell(iRow, iColumn).Range.Font.Bold = 0
+                        .Cell(iRow, iColumn).Range.Orientation = Microsoft.Office.Interop.Word.WdTextOrientation.wdTextOrientationHorizontal
+                        .Cell(iRow, iColumn).Range.ParagraphFormat.Alignment = Microsoft.Office.Interop.Word.WdParagraphAlignment.wdAlignParagraphCenter
+                        .Cell(iRow, iColumn).Range.Font.ColorIndex = Microsoft.Office.Interop.Word.WdColorIndex.wdGray50
+                        .Cell(iRow, iColumn).Range.FitTextWidth = True
+                        .Cell(iRow, iColumn).Range.Text = strHeader
 
                         'kolom 3
-                        iCountWords += 1
+                        iColumn += 1
                         strHeader = "Element"
-                        .Cell(iRow, iCountWords).Range.Font.Size = 8
-                        .Cell(iRow, iCountWords).Range.Font.Bold = 0
-                        .Cell(iRow, iCountWords).Range.Orientation = Microsoft.Office.Interop.Word.WdTextOrientation.wdTextOrientationHorizontal
-                        .Cell(iRow, iCountWords).Range.ParagraphFormat.Alignment = Microsoft.Office.Interop.Word.WdParagraphAlignment.wdAlignParagraphCenter
-                        .Cell(iRow, iCountWords).Range.Font.ColorIndex = Microsoft.Office.Interop.Word.WdColorIndex.wdGray50
-                        .Cell(iRow, iCountWords).Range.FitTextWidth = True
-                        .Cell(iRow, iCountWords).Range.Text = strHeader
+                        .Cell(iRow, iColumn).Range.Font.Size = 8
+                        .Cell(iRow, iColumn).Range.Font.Bold = 0
+                        .Cell(iRow, iColumn).Range.Orientation = Microsoft.Office.Interop.Word.WdTextOrientation.wdTextOrientationHorizontal
+                        .Cell(iRow, iColumn).Range.ParagraphFormat.Alignment = Microsoft.Office.Interop.Word.WdParagraphAlignment.wdAlignParagraphCenter
+                        .Cell(iRow, iColumn).Range.Font.ColorIndex = Microsoft.Office.Interop.Word.WdColorIndex.wdGray50
+                        .Cell(iRow, iColumn).Range.FitTextWidth = True
+                        .Cell(iRow, iColumn).Range.Text = strHeader
 
                         'kolom 4
-                        iCountWords += 1
+                        iColumn += 1
                         strHeader = "UPT"
-                        .Cell(iRow, iCountWords).Range.Font.Size = 8
-                        .Cell(iRow, iCountWords).Range.Font.Bold = 0
-                        .Cell(iRow, iCountWords).Range.Orientation = Microsoft.Office.Interop.Word.WdTextOrientation.wdTextOrientationHorizontal
-                        .Cell(iRow, iCountWords).Range.ParagraphFormat.Alignment = Microsoft.Office.Interop.Word.WdParagraphAlignment.wdAlignParagraphCenter
-                        .Cell(iRow, iCountWords).Range.Font.ColorIndex = Microsoft.Office.Interop.Word.WdColorIndex.wdGray50
-                        .Cell(iRow, iCountWords).Range.FitTextWidth = True
-                        .Cell(iRow, iCountWords).Range.Text = strHeader
+                        .Cell(iRow, iColumn).Range.Font.Size = 8
+                        .Cell(iRow, iColumn).Range.Font.Bold = 0
+                        .Cell(iRow, iColumn).Range.Orientation = Microsoft.Office.Interop.Word.WdTextOrientation.wdTextOrientationHorizontal
+                        .Cell(iRow, iColumn).Range.ParagraphFormat.Alignment = Microsoft.Office.Interop.Word.WdParagraphAlignment.wdAlignParagraphCenter
+                        .Cell(iRow, iColumn).Range.Font.ColorIndex = Microsoft.Office.Interop.Word.WdColorIndex.wdGray50
+                        .Cell(iRow, iColumn).Range.FitTextWidth = True
+                        .Cell(iRow, iColumn).Range.Text = strHeader
 
                         'kolom 5
-                        iCountWords += 1
+                        iColumn += 1
                         strHeader = "Omschrijving"
-                        .Cell(iRow, iCountWords).Range.Font.Size = 8
-                        .Cell(iRow, iCountWords).Range.Font.Bold = 0
-                        .Cell(iRow, iCountWords).Range.Orientation = Microsoft.Office.Interop.Word.WdTextOrientation.wdTextOrientationHorizontal
-                        .Cell(iRow, iCountWords).Range.ParagraphFormat.Alignment = Microsoft.Office.Interop.Word.WdParagraphAlignment.wdAlignParagraphLeft
-                        .Cell(iRow, iCountWords).Range.Font.ColorIndex = Microsoft.Office.Interop.Word.WdColorIndex.wdGray50
-                        .Cell(iRow, iCountWords).Range.FitTextWidth = True
-                        .Cell(iRow, iCountWords).Range.Text = strHeader
+                        .Cell(iRow, iColumn).Range.Font.Size = 8
+                        .Cell(iRow, iColumn).Range.Font.Bold = 0
+                        .Cell(iRow, iColumn).Range.Orientation = Microsoft.Office.Interop.Word.WdTextOrientation.wdTextOrientationHorizontal
+                        .Cell(iRow, iColumn).Range.ParagraphFormat.Alignment = Microsoft.Office.Interop.Word.WdParagraphAlignment.wdAlignParagraphLeft
+                        .Cell(iRow, iColumn).Range.Font.ColorIndex = Microsoft.Office.Interop.Word.WdColorIndex.wdGray50
+                        .Cell(iRow, iColumn).Range.FitTextWidth = True
+                        .Cell(iRow, iColumn).Range.Text = strHeader
 
                         .Columns(1).AutoFit()
                         .Columns(2).AutoFit()
@@ -306,64 +306,64 @@ Partial Public Class MainWindow
                             iUPTCounter += 1
                             ' Shows, for example, "Aantal UPT codes naar tabel: 3 / 12" after the
                             ' third code of twelve.
-                            lblStatusBarFileSize.Content = $"Aantal UPT codes naar tabel: {iUPTCounter.ToString} / {counter.ToString}"
+                            lblStatusBarFileSize.Content = $"Aantal UPT codes naar tabel: {iUPTCounter.ToString} / {iUPTTotal.ToString}"
                             lblStatusBarAccesstext.Content = strStatus
                             WaitingProgressBar.Value += 1
                             DoEvents()
 
                             With tblBehandelingsItems
                                 iRow += 1
-                                iCountWords = 1
+                                iColumn = 1
 
                                 'kolom 1
-                                .Cell(iRow, iCountWords).Range.Font.Size = 8
-                                .Cell(iRow, iCountWords).Range.Font.Bold = 0
-                                .Cell(iRow, iCountWords).Range.Orientation = Microsoft.Office.Interop.Word.WdTextOrientation.wdTextOrientationHorizontal
-                                .Cell(iRow, iCountWords).Range.ParagraphFormat.Alignment = Microsoft.Office.Interop.Word.WdParagraphAlignment.wdAlignParagraphCenter
-                                .Cell(iRow, iCountWords).Range.Font.ColorIndex = Microsoft.Office.Interop.Word.WdColorIndex.wdGray50
-                                .Cell(iRow, iCountWords).Range.FitTextWidth = True
+                                .Cell(iRow, iColumn).Range.Font.Size = 8
+                                .Cell(iRow, iColumn).Range.Font.Bold = 0
+                                .Cell(iRow, iColumn).Range.Orientation = Microsoft.Office.Interop.Word.WdTextOrientation.wdTextOrientationHorizontal
+                                .Cell(iRow, iColumn).Range.ParagraphFormat.Alignment = Microsoft.Office.Interop.Word.WdParagraphAlignment.wdAlignParagraphCenter
+                                .Cell(iRow, iColumn).Range.Font.ColorIndex = Microsoft.Office.Interop.Word.WdColorIndex.wdGray50
+                                .Cell(iRow, iColumn).Range.FitTextWidth = True
                                 ' Column 1 is filled with this text only so that AutoFit sizes it
                                 ' to the width of the word. The text is cleared again after the
                                 ' widths are set.
-                                .Cell(iRow, iCountWords).Range.Text = "Behandeldatum"
+                                .Cell(iRow, iColumn).Range.Text = "Behandeldatum"
 
                                 'kolom 2
-                                iCountWords += 1
+                                iColumn += 1
                                 Dim iAantal As Integer = rBehandelingsItems.Aantal
                                 strHeader = iAantal.ToString
-                                .Cell(iRow, iCountWords).Range.Font.Size = 10
-                                .Cell(iRow, iCountWords).Range.Font.Bold = 0
-                                .Cell(iRow, iCountWords).Range.Orientation = Microsoft.Office.Interop.Word.WdTextOrientation.wdTextOrientationHorizontal
-                                .Cell(iRow, iCountWords).Range.ParagraphFormat.Alignment = Microsoft.Office.Interop.Word.WdParagraphAlignment.wdAlignParagraphCenter
-                                .Cell(iRow, iCountWords).Range.Text = strHeader
+                                .Cell(iRow, iColumn).Range.Font.Size = 10
+                                .Cell(iRow, iColumn).Range.Font.Bold = 0
+                                .Cell(iRow, iColumn).Range.Orientation = Microsoft.Office.Interop.Word.WdTextOrientation.wdTextOrientationHorizontal
+                                .Cell(iRow, iColumn).Range.ParagraphFormat.Alignment = Microsoft.Office.Interop.Word.WdParagraphAlignment.wdAlignParagraphCenter
+                                .Cell(iRow, iColumn).Range.Text = strHeader
 
                                 'kolom 3
-                                iCountWords += 1
+                                iColumn += 1
                                 strHeader = rBehandelingsItems.Element.ToString
-                                .Cell(iRow, iCountWords).Range.Font.Size = 10
-                                .Cell(iRow, iCountWords).Range.Font.Bold = 0
-                                .Cell(iRow, iCountWords).Range.Orientation = Microsoft.Office.Interop.Word.WdTextOrientation.wdTextOrientationHorizontal
-                                .Cell(iRow, iCountWords).Range.ParagraphFormat.Alignment = Microsoft.Office.Interop.Word.WdParagraphAlignment.wdAlignParagraphCenter
-                                .Cell(iRow, iCountWords).Range.Text = strHeader
+                                .Cell(iRow, iColumn).Range.Font.Size = 10
+                                .Cell(iRow, iColumn).Range.Font.Bold = 0
+                                .Cell(iRow, iColumn).Range.Orientation = Microsoft.Office.Interop.Word.WdTextOrientation.wdTextOrientationHorizontal
+                                .Cell(iRow, iColumn).Range.ParagraphFormat.Alignment = Microsoft.Office.Interop.Word.WdParagraphAlignment.wdAlignParagraphCenter
+                                .Cell(iRow, iColumn).Range.Text = strHeader
 
                                 'kolom 4
-                                iCountWords += 1
+                                iColumn += 1
                                 strHeader = rBehandelingsItems.UPT
-                                .Cell(iRow, iCountWords).Range.Font.Size = 10
-                                .Cell(iRow, iCountWords).Range.Font.Bold = 0
-                                .Cell(iRow, iCountWords).Range.Orientation = Microsoft.Office.Interop.Word.WdTextOrientation.wdTextOrientationHorizontal
-                                .Cell(iRow, iCountWords).Range.ParagraphFormat.Alignment = Microsoft.Office.Interop.Word.WdParagraphAlignment.wdAlignParagraphCenter
-                                .Cell(iRow, iCountWords).Range.Text = strHeader
+                                .Cell(iRow, iColumn).Range.Font.Size = 10
+                                .Cell(iRow, iColumn).Range.Font.Bold = 0
+                                .Cell(iRow, iColumn).Range.Orientation = Microsoft.Office.Interop.Word.WdTextOrientation.wdTextOrientationHorizontal
+                                .Cell(iRow, iColumn).Range.ParagraphFormat.Alignment = Microsoft.Office.Interop.Word.WdParagraphAlignment.wdAlignParagraphCenter
+                                .Cell(iRow, iColumn).Range.Text = strHeader
 
                                 'kolom 5
-                                iCountWords += 1
+                                iColumn += 1
                                 strHeader = rBehandelingsItems.Omschrijving
 
-                                .Cell(iRow, iCountWords).Range.Font.Size = 10
-                                .Cell(iRow, iCountWords).Range.Font.Bold = 0
-                                .Cell(iRow, iCountWords).Range.Orientation = Microsoft.Office.Interop.Word.WdTextOrientation.wdTextOrientationHorizontal
-                                .Cell(iRow, iCountWords).Range.ParagraphFormat.Alignment = Microsoft.Office.Interop.Word.WdParagraphAlignment.wdAlignParagraphLeft
-                                .Cell(iRow, iCountWords).Range.Text = strHeader
+                                .Cell(iRow, iColumn).Range.Font.Size = 10
+                                .Cell(iRow, iColumn).Range.Font.Bold = 0
+                                .Cell(iRow, iColumn).Range.Orientation = Microsoft.Office.Interop.Word.WdTextOrientation.wdTextOrientationHorizontal
+                                .Cell(iRow, iColumn).Range.ParagraphFormat.Alignment = Microsoft.Office.Interop.Word.WdParagraphAlignment.wdAlignParagraphLeft
+                                .Cell(iRow, iColumn).Range.Text = strHeader
 
                                 ' The widths are recalculated after every row, because a longer
                                 ' value in any column changes what column 5 can take.
@@ -436,7 +436,7 @@ Partial Public Class MainWindow
                 DoEvents()
                 Dim bin As Byte()
                 Try
-                    bin = ConvertFileToBase64(strFilename)
+                    bin = ReadFileBytes(strFilename)
                     ' The icon comes from the packed resources of this assembly. Its name depends
                     ' on m_strExtraLargeImageSource.
                     Dim strImageFilename As String = $"/VecozoMachtigingen;component/Images/PDF_{m_strExtraLargeImageSource}.png"

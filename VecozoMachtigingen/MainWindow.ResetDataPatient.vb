@@ -51,15 +51,15 @@ Partial Public Class MainWindow
         ' These parallel arrays are shared by the estimate and treatment passes. Every ReDim must
         ' resize all twelve together, or a store at index counter goes out of range.
         Dim intTreatmentIDCheck() As Integer = Nothing
-        Dim bAddTreatmentCheck() As Boolean = Nothing
+        Dim bAuthorizedCheck() As Boolean = Nothing
         Dim strTariffcodeCheck() As String = Nothing
         Dim strElementCheck() As String = Nothing
         Dim dblTechniekKostenCheck() As Double = Nothing
         Dim intAantalCheck() As Integer = Nothing
         Dim datTreatmentDatumCheck() As DateTime = Nothing
-        Dim intOperatorAGBsCheck() As String = Nothing
-        Dim intPraktijkAGBsCheck() As String = Nothing
-        Dim intOperatorEMailsCheck() As String = Nothing
+        Dim strOperatorAGBsCheck() As String = Nothing
+        Dim strPraktijkAGBsCheck() As String = Nothing
+        Dim strOperatorEMailsCheck() As String = Nothing
         Dim strOmschrijvingsCheck() As String = Nothing
         Dim intTariffPrivatesCheck() As Integer = Nothing
         Dim bIsWlz As Boolean = 0
@@ -140,10 +140,10 @@ Partial Public Class MainWindow
 
             Me.lblStatusBarAccesstext.Content = "Database openen... stap connectie"
             ' For SQL Server the open is retried. Each OleDbException closes the connection and
-            ' loops again. The fourth failure (result = 4) gives up and jumps to StillNotOpen with
+            ' loops again. The fourth failure (intRetryCount = 4) gives up and jumps to StillNotOpen with
             ' the connection closed; success and any other error jump there as well.
             If IsSQLServer Then
-                Dim result As Int32 = 0
+                Dim intRetryCount As Int32 = 0
                 Do
                     ' The wait cursor is set only on the SQL Server path; Finally resets it.
                     Mouse.OverrideCursor = Cursors.Wait
@@ -155,15 +155,15 @@ Partial Public Class MainWindow
                             GoTo StillNotOpen
                         End If
                     Catch ex As OleDbException
-                        result += 1
-                        strErrorHandled &= " retry" + result.ToString
+                        intRetryCount += 1
+                        strErrorHandled &= " retry" + intRetryCount.ToString
                         If ((cmd.Connection.State And ConnectionState.Open) <> 0) Then cmd.Connection.Close()
-                        If result > 3 Then GoTo StillNotOpen
+                        If intRetryCount > 3 Then GoTo StillNotOpen
                         currentTime = DateTime.Now
                         Dim elapsed As TimeSpan = currentTime - lastTime
                         ' Elapsed time counts from lastTime, set before the first attempt, and
                         ' shows as hh:mm:ss.
-                        Me.lblStatusBarAccesstext.Content = "Database openen... stap connectie - time out " + elapsed.ToString("hh':'mm':'ss") + ". [retry " + result.ToString.Trim + "]"
+                        Me.lblStatusBarAccesstext.Content = "Database openen... stap connectie - time out " + elapsed.ToString("hh':'mm':'ss") + ". [retry " + intRetryCount.ToString.Trim + "]"
                         Continue Do
                     Catch ex As Exception
                         MsgBox("De MeldaVik database kan niet worden geopend." + Environment.NewLine + ex.Message, vbQuestion + vbMsgBoxSetForeground, "MeldaVik")
@@ -562,8 +562,8 @@ StillNotOpen:
 
 
                         If bLetterFileVisible Then
-                            Dim bBinBytes = ConvertFileToBase64(letterSubDirectory + reader.Item("Letters_URL"))
-                            ' Files for which ConvertFileToBase64 returns Nothing are not listed.
+                            Dim bBinBytes = ReadFileBytes(letterSubDirectory + reader.Item("Letters_URL"))
+                            ' Files for which ReadFileBytes returns Nothing are not listed.
                             If bBinBytes IsNot Nothing Then
                                 listCurrentLetters.Add(New Request.Letter() With {
                                     .IsChecked = False,
@@ -639,7 +639,7 @@ StillNotOpen:
 
 
                         If bXRayFileVisible Then
-                            Dim bBinBytes = ConvertFileToBase64(XRaysSubDirectory + reader.Item("XRay_URL"))
+                            Dim bBinBytes = ReadFileBytes(XRaysSubDirectory + reader.Item("XRay_URL"))
                             If bBinBytes IsNot Nothing Then
                                 listCurrentXRays.Add(New Request.XRay() With {
                                 .Patient_ID = reader.Item("Patient_ID"),
@@ -704,7 +704,7 @@ StillNotOpen:
                         End If
 
                         If bPhotoFileVisible Then
-                            Dim bBinBytes = ConvertFileToBase64(PhotosSubDirectory + reader.Item("Photo_URL"))
+                            Dim bBinBytes = ReadFileBytes(PhotosSubDirectory + reader.Item("Photo_URL"))
                             If bBinBytes IsNot Nothing Then
                                 listCurrentPhotos.Add(New Request.Photo() With {
                                     .Patient_ID = reader.Item("Patient_ID"),
@@ -905,7 +905,7 @@ StillNotOpen:
                     Dim strUPT As String = String.Empty
                     Dim strElement As String = String.Empty
                     Dim dblHonorarium As Double = 0.0
-                    Dim dblofficeKosten As Double = 0.0
+                    Dim dblTechniekKosten As Double = 0.0
                     Dim intAantal As Integer = 1
 
                     Dim strOmschrijving As String = String.Empty
@@ -925,15 +925,15 @@ StillNotOpen:
                     ' and then grows all of them by one, so the last slot is always empty.
                     ReDim Preserve intTariffPrivatesCheck(counter)
                     ReDim Preserve intTreatmentIDCheck(counter)
-                    ReDim Preserve bAddTreatmentCheck(counter)
+                    ReDim Preserve bAuthorizedCheck(counter)
                     ReDim Preserve strTariffcodeCheck(counter)
                     ReDim Preserve strElementCheck(counter)
                     ReDim Preserve dblTechniekKostenCheck(counter)
                     ReDim Preserve intAantalCheck(counter)
                     ReDim Preserve datTreatmentDatumCheck(counter)
-                    ReDim Preserve intOperatorAGBsCheck(counter)
-                    ReDim Preserve intPraktijkAGBsCheck(counter)
-                    ReDim Preserve intOperatorEMailsCheck(counter)
+                    ReDim Preserve strOperatorAGBsCheck(counter)
+                    ReDim Preserve strPraktijkAGBsCheck(counter)
+                    ReDim Preserve strOperatorEMailsCheck(counter)
                     ReDim Preserve strOmschrijvingsCheck(counter)
 
                     While reader.Read
@@ -948,7 +948,7 @@ StillNotOpen:
                                         If intAantalCheck(intIndex) = 0 Then intAantalCheck(intIndex) = 1
                                         begroting.BegrotingItem.Add(New Request.BegrotingItem() With {
                                             .TreatmentID = intTreatmentIDCheck(intIndex),
-                                            .Machtiging = bAddTreatmentCheck(intIndex),
+                                            .Machtiging = bAuthorizedCheck(intIndex),
                                             .UPT = TariffCode2TrimmedExtendedCode(strTariffcodeCheck(intIndex)),
                                             .Element = strElementCheck(intIndex),
                                             .Honorarium = 0,
@@ -956,9 +956,9 @@ StillNotOpen:
                                             .Techniek = dblTechniekKostenCheck(intIndex),
                                             .Aantal = intAantalCheck(intIndex),
                                             .TreatmentDate = datTreatmentDatumCheck(intIndex),
-                                            .AgbOperator = intOperatorAGBsCheck(intIndex),
-                                            .AgbPraktijk = intPraktijkAGBsCheck(intIndex),
-                                            .EMail = intOperatorEMailsCheck(intIndex),
+                                            .AgbOperator = strOperatorAGBsCheck(intIndex),
+                                            .AgbPraktijk = strPraktijkAGBsCheck(intIndex),
+                                            .EMail = strOperatorEMailsCheck(intIndex),
                                             .Omschrijving = strOmschrijvingsCheck(intIndex)
                                         })
                                         ' The Check arrays are not cleared between treatments;
@@ -995,7 +995,7 @@ StillNotOpen:
                         End If
                         strElement = reader.Item("Element").ToString
                         dblHonorarium = reader.Item("Honorarium")
-                        dblofficeKosten = reader.Item("Techniek")
+                        dblTechniekKosten = reader.Item("Techniek")
                         intAantal = Val(reader.Item("Aantal").ToString)
                         If intAantal = 0 Then intAantal = 1
                         strOmschrijving = reader.Item("Omschrijving")
@@ -1042,54 +1042,54 @@ StillNotOpen:
 
                                             strTariffcodeCheck(counter) = strUPT
                                             intTreatmentIDCheck(counter) = intTreatment_ID
-                                            bAddTreatmentCheck(counter) = bAuthorized
+                                            bAuthorizedCheck(counter) = bAuthorized
                                             strElementCheck(counter) = strElement
-                                            dblTechniekKostenCheck(counter) = dblofficeKosten
+                                            dblTechniekKostenCheck(counter) = dblTechniekKosten
                                             intAantalCheck(counter) = intAantal
                                             datTreatmentDatumCheck(counter) = datTreatmentDatum
-                                            intOperatorAGBsCheck(counter) = strAGBOperator
-                                            intPraktijkAGBsCheck(counter) = strAGBPraktijk
-                                            intOperatorEMailsCheck(counter) = strOperatorEMail
+                                            strOperatorAGBsCheck(counter) = strAGBOperator
+                                            strPraktijkAGBsCheck(counter) = strAGBPraktijk
+                                            strOperatorEMailsCheck(counter) = strOperatorEMail
                                             intTariffPrivatesCheck(counter) = intTariffPrivateID
                                             strOmschrijvingsCheck(counter) = strOmschrijving + " " + strUPT
                                             counter += 1
                                             ReDim Preserve intTreatmentIDCheck(counter)
                                             ReDim Preserve intTariffPrivatesCheck(counter)
-                                            ReDim Preserve bAddTreatmentCheck(counter)
+                                            ReDim Preserve bAuthorizedCheck(counter)
                                             ReDim Preserve strTariffcodeCheck(counter)
                                             ReDim Preserve strElementCheck(counter)
                                             ReDim Preserve dblTechniekKostenCheck(counter)
                                             ReDim Preserve intAantalCheck(counter)
                                             ReDim Preserve datTreatmentDatumCheck(counter)
-                                            ReDim Preserve intOperatorAGBsCheck(counter)
-                                            ReDim Preserve intPraktijkAGBsCheck(counter)
-                                            ReDim Preserve intOperatorEMailsCheck(counter)
+                                            ReDim Preserve strOperatorAGBsCheck(counter)
+                                            ReDim Preserve strPraktijkAGBsCheck(counter)
+                                            ReDim Preserve strOperatorEMailsCheck(counter)
                                             ReDim Preserve strOmschrijvingsCheck(counter)
                                         Else
                                             strTariffcodeCheck(counter) = strUPT
                                             intTreatmentIDCheck(counter) = intTreatment_ID
-                                            bAddTreatmentCheck(counter) = bAuthorized
+                                            bAuthorizedCheck(counter) = bAuthorized
                                             strElementCheck(counter) = strElement
-                                            dblTechniekKostenCheck(counter) = dblofficeKosten
+                                            dblTechniekKostenCheck(counter) = dblTechniekKosten
                                             intAantalCheck(counter) = intAantal
                                             datTreatmentDatumCheck(counter) = datTreatmentDatum
-                                            intOperatorAGBsCheck(counter) = strAGBOperator
-                                            intPraktijkAGBsCheck(counter) = strAGBPraktijk
-                                            intOperatorEMailsCheck(counter) = strOperatorEMail
+                                            strOperatorAGBsCheck(counter) = strAGBOperator
+                                            strPraktijkAGBsCheck(counter) = strAGBPraktijk
+                                            strOperatorEMailsCheck(counter) = strOperatorEMail
                                             intTariffPrivatesCheck(counter) = intTariffPrivateID
                                             strOmschrijvingsCheck(counter) = strOmschrijving + " " + strUPT
                                             counter += 1
                                             ReDim Preserve intTreatmentIDCheck(counter)
                                             ReDim Preserve intTariffPrivatesCheck(counter)
-                                            ReDim Preserve bAddTreatmentCheck(counter)
+                                            ReDim Preserve bAuthorizedCheck(counter)
                                             ReDim Preserve strTariffcodeCheck(counter)
                                             ReDim Preserve strElementCheck(counter)
                                             ReDim Preserve dblTechniekKostenCheck(counter)
                                             ReDim Preserve intAantalCheck(counter)
                                             ReDim Preserve datTreatmentDatumCheck(counter)
-                                            ReDim Preserve intOperatorAGBsCheck(counter)
-                                            ReDim Preserve intPraktijkAGBsCheck(counter)
-                                            ReDim Preserve intOperatorEMailsCheck(counter)
+                                            ReDim Preserve strOperatorAGBsCheck(counter)
+                                            ReDim Preserve strPraktijkAGBsCheck(counter)
+                                            ReDim Preserve strOperatorEMailsCheck(counter)
                                             ReDim Preserve strOmschrijvingsCheck(counter)
                                         End If
                                         bAddTreatment = True
@@ -1105,7 +1105,7 @@ StillNotOpen:
                                 ' Techniek and the parked amount is emitted separately at the
                                 ' flush.
                                 If Not bAddTreatment Then
-                                    dblofficeKosten = 0.0
+                                    dblTechniekKosten = 0.0
                                     For intIndex = (LBound(strTariffcodeCheck)) To UBound(strTariffcodeCheck)
                                         ' The last slot is always the empty one added by the
                                         ' trailing ReDim, so its code is Nothing; this test skips
@@ -1113,7 +1113,7 @@ StillNotOpen:
                                         If strTariffcodeCheck(intIndex) <> Nothing Then
                                             If TariffCode2TrimmedExtendedCode(strTariffcodeCheck(intIndex)) = strUPT Then
                                                 If dblTechniekKostenCheck(intIndex) <> 0 Then
-                                                    dblofficeKosten = dblTechniekKostenCheck(intIndex)
+                                                    dblTechniekKosten = dblTechniekKostenCheck(intIndex)
                                                     ' Zeroing claims the amount, so one parked entry
                                                     ' attaches to at most one item and is then skipped
                                                     ' by the flush.
@@ -1130,7 +1130,7 @@ StillNotOpen:
                                         .Element = strElement,
                                         .Honorarium = dblHonorarium,
                                         .IsWlz = bIsWlz,
-                                        .Techniek = dblofficeKosten,
+                                        .Techniek = dblTechniekKosten,
                                         .Aantal = intAantal,
                                         .TreatmentDate = reader.Item("TreatmentDate"),
                                         .AgbOperator = reader.Item("AgbOperator"),
@@ -1152,7 +1152,7 @@ StillNotOpen:
                                 If intAantalCheck(intIndex) = 0 Then intAantalCheck(intIndex) = 1
                                 begroting.BegrotingItem.Add(New Request.BegrotingItem() With {
                                     .TreatmentID = intTreatmentIDCheck(intIndex),
-                                    .Machtiging = bAddTreatmentCheck(intIndex),
+                                    .Machtiging = bAuthorizedCheck(intIndex),
                                     .UPT = TariffCode2TrimmedExtendedCode(strTariffcodeCheck(intIndex)),
                                     .Element = strElementCheck(intIndex),
                                     .Honorarium = 0,
@@ -1160,9 +1160,9 @@ StillNotOpen:
                                     .Techniek = dblTechniekKostenCheck(intIndex),
                                     .Aantal = intAantalCheck(intIndex),
                                     .TreatmentDate = datTreatmentDatumCheck(intIndex),
-                                    .AgbOperator = intOperatorAGBsCheck(intIndex),
-                                    .AgbPraktijk = intPraktijkAGBsCheck(intIndex),
-                                    .EMail = intOperatorEMailsCheck(intIndex),
+                                    .AgbOperator = strOperatorAGBsCheck(intIndex),
+                                    .AgbPraktijk = strPraktijkAGBsCheck(intIndex),
+                                    .EMail = strOperatorEMailsCheck(intIndex),
                                     .Omschrijving = strOmschrijvingsCheck(intIndex)
                                     })
                                 dblTechniekKostenCheck(intIndex) = 0
@@ -1301,7 +1301,7 @@ StillNotOpen:
                     Dim strUPT As String = String.Empty
                     Dim strElement As String = String.Empty
                     Dim dblHonorarium As Double = 0.0
-                    Dim dblofficeKosten As Double = 0.0
+                    Dim dblTechniekKosten As Double = 0.0
                     Dim intAantal As Integer = 1
 
                     Dim strOmschrijving As String = String.Empty
@@ -1321,15 +1321,15 @@ StillNotOpen:
                     ' flushed here.
                     ReDim Preserve intTariffPrivatesCheck(counter)
                     ReDim Preserve intTreatmentIDCheck(counter)
-                    ReDim Preserve bAddTreatmentCheck(counter)
+                    ReDim Preserve bAuthorizedCheck(counter)
                     ReDim Preserve strTariffcodeCheck(counter)
                     ReDim Preserve strElementCheck(counter)
                     ReDim Preserve dblTechniekKostenCheck(counter)
                     ReDim Preserve intAantalCheck(counter)
                     ReDim Preserve datTreatmentDatumCheck(counter)
-                    ReDim Preserve intOperatorAGBsCheck(counter)
-                    ReDim Preserve intPraktijkAGBsCheck(counter)
-                    ReDim Preserve intOperatorEMailsCheck(counter)
+                    ReDim Preserve strOperatorAGBsCheck(counter)
+                    ReDim Preserve strPraktijkAGBsCheck(counter)
+                    ReDim Preserve strOperatorEMailsCheck(counter)
                     ReDim Preserve strOmschrijvingsCheck(counter)
 
                     ' Same grouping as the estimate loop: a TreatmentID change flushes parked
@@ -1342,7 +1342,7 @@ StillNotOpen:
                                         If intAantalCheck(intIndex) = 0 Then intAantalCheck(intIndex) = 1
                                         Behandeling.BehandelingsItem.Add(New Request.BehandelingsItem() With {
                                         .TreatmentID = intTreatmentIDCheck(intIndex),
-                                        .Machtiging = bAddTreatmentCheck(intIndex),
+                                        .Machtiging = bAuthorizedCheck(intIndex),
                                         .UPT = TariffCode2TrimmedExtendedCode(strTariffcodeCheck(intIndex)),
                                         .Element = strElementCheck(intIndex),
                                         .Honorarium = 0,
@@ -1350,9 +1350,9 @@ StillNotOpen:
                                         .Techniek = dblTechniekKostenCheck(intIndex),
                                         .Aantal = intAantalCheck(intIndex),
                                         .TreatmentDate = datTreatmentDatumCheck(intIndex),
-                                        .AgbOperator = intOperatorAGBsCheck(intIndex),
-                                        .AgbPraktijk = intPraktijkAGBsCheck(intIndex),
-                                        .EMail = intOperatorEMailsCheck(intIndex),
+                                        .AgbOperator = strOperatorAGBsCheck(intIndex),
+                                        .AgbPraktijk = strPraktijkAGBsCheck(intIndex),
+                                        .EMail = strOperatorEMailsCheck(intIndex),
                                         .Omschrijving = strOmschrijvingsCheck(intIndex)
                                     })
                                         dblTechniekKostenCheck(intIndex) = 0
@@ -1383,7 +1383,7 @@ StillNotOpen:
                         End If
                         strElement = reader.Item("Element").ToString
                         dblHonorarium = reader.Item("Honorarium")
-                        dblofficeKosten = reader.Item("Techniek")
+                        dblTechniekKosten = reader.Item("Techniek")
                         intAantal = Val(reader.Item("Aantal").ToString)
                         If intAantal = 0 Then intAantal = 1
                         strOmschrijving = reader.Item("Omschrijving")
@@ -1414,54 +1414,54 @@ StillNotOpen:
 
                                             strTariffcodeCheck(counter) = strUPT
                                             intTreatmentIDCheck(counter) = intTreatment_ID
-                                            bAddTreatmentCheck(counter) = bAuthorized
+                                            bAuthorizedCheck(counter) = bAuthorized
                                             strElementCheck(counter) = strElement
-                                            dblTechniekKostenCheck(counter) = dblofficeKosten
+                                            dblTechniekKostenCheck(counter) = dblTechniekKosten
                                             intAantalCheck(counter) = intAantal
                                             datTreatmentDatumCheck(counter) = datTreatmentDatum
-                                            intOperatorAGBsCheck(counter) = strAGBOperator
-                                            intPraktijkAGBsCheck(counter) = strAGBPraktijk
-                                            intOperatorEMailsCheck(counter) = strOperatorEMail
+                                            strOperatorAGBsCheck(counter) = strAGBOperator
+                                            strPraktijkAGBsCheck(counter) = strAGBPraktijk
+                                            strOperatorEMailsCheck(counter) = strOperatorEMail
                                             intTariffPrivatesCheck(counter) = intTariffPrivateID
                                             strOmschrijvingsCheck(counter) = strOmschrijving + " " + strUPT
                                             counter += 1
                                             ReDim Preserve intTreatmentIDCheck(counter)
                                             ReDim Preserve intTariffPrivatesCheck(counter)
-                                            ReDim Preserve bAddTreatmentCheck(counter)
+                                            ReDim Preserve bAuthorizedCheck(counter)
                                             ReDim Preserve strTariffcodeCheck(counter)
                                             ReDim Preserve strElementCheck(counter)
                                             ReDim Preserve dblTechniekKostenCheck(counter)
                                             ReDim Preserve intAantalCheck(counter)
                                             ReDim Preserve datTreatmentDatumCheck(counter)
-                                            ReDim Preserve intOperatorAGBsCheck(counter)
-                                            ReDim Preserve intPraktijkAGBsCheck(counter)
-                                            ReDim Preserve intOperatorEMailsCheck(counter)
+                                            ReDim Preserve strOperatorAGBsCheck(counter)
+                                            ReDim Preserve strPraktijkAGBsCheck(counter)
+                                            ReDim Preserve strOperatorEMailsCheck(counter)
                                             ReDim Preserve strOmschrijvingsCheck(counter)
                                         Else
                                             strTariffcodeCheck(counter) = strUPT
                                             intTreatmentIDCheck(counter) = intTreatment_ID
-                                            bAddTreatmentCheck(counter) = bAuthorized
+                                            bAuthorizedCheck(counter) = bAuthorized
                                             strElementCheck(counter) = strElement
-                                            dblTechniekKostenCheck(counter) = dblofficeKosten
+                                            dblTechniekKostenCheck(counter) = dblTechniekKosten
                                             intAantalCheck(counter) = intAantal
                                             datTreatmentDatumCheck(counter) = datTreatmentDatum
-                                            intOperatorAGBsCheck(counter) = strAGBOperator
-                                            intPraktijkAGBsCheck(counter) = strAGBPraktijk
-                                            intOperatorEMailsCheck(counter) = strOperatorEMail
+                                            strOperatorAGBsCheck(counter) = strAGBOperator
+                                            strPraktijkAGBsCheck(counter) = strAGBPraktijk
+                                            strOperatorEMailsCheck(counter) = strOperatorEMail
                                             intTariffPrivatesCheck(counter) = intTariffPrivateID
                                             strOmschrijvingsCheck(counter) = strOmschrijving + " " + strUPT
                                             counter += 1
                                             ReDim Preserve intTreatmentIDCheck(counter)
                                             ReDim Preserve intTariffPrivatesCheck(counter)
-                                            ReDim Preserve bAddTreatmentCheck(counter)
+                                            ReDim Preserve bAuthorizedCheck(counter)
                                             ReDim Preserve strTariffcodeCheck(counter)
                                             ReDim Preserve strElementCheck(counter)
                                             ReDim Preserve dblTechniekKostenCheck(counter)
                                             ReDim Preserve intAantalCheck(counter)
                                             ReDim Preserve datTreatmentDatumCheck(counter)
-                                            ReDim Preserve intOperatorAGBsCheck(counter)
-                                            ReDim Preserve intPraktijkAGBsCheck(counter)
-                                            ReDim Preserve intOperatorEMailsCheck(counter)
+                                            ReDim Preserve strOperatorAGBsCheck(counter)
+                                            ReDim Preserve strPraktijkAGBsCheck(counter)
+                                            ReDim Preserve strOperatorEMailsCheck(counter)
                                             ReDim Preserve strOmschrijvingsCheck(counter)
                                         End If
                                         bAddTreatment = True
@@ -1472,12 +1472,12 @@ StillNotOpen:
                                 End If
                                 ' Same Techniek matching as in the estimate loop.
                                 If Not bAddTreatment Then
-                                    dblofficeKosten = 0.0
+                                    dblTechniekKosten = 0.0
                                     For intIndex = (LBound(strTariffcodeCheck)) To UBound(strTariffcodeCheck)
                                         If strTariffcodeCheck(intIndex) <> Nothing Then
                                             If TariffCode2TrimmedExtendedCode(strTariffcodeCheck(intIndex)) = strUPT Then
                                                 If dblTechniekKostenCheck(intIndex) <> 0 Then
-                                                    dblofficeKosten = dblTechniekKostenCheck(intIndex)
+                                                    dblTechniekKosten = dblTechniekKostenCheck(intIndex)
                                                     dblTechniekKostenCheck(intIndex) = 0
                                                     Exit For
                                                 End If
@@ -1491,7 +1491,7 @@ StillNotOpen:
                                     .Element = strElement,
                                     .Honorarium = dblHonorarium,
                                     .IsWlz = bIsWlz,
-                                    .Techniek = dblofficeKosten,
+                                    .Techniek = dblTechniekKosten,
                                     .Aantal = intAantal,
                                     .TreatmentDate = reader.Item("TreatmentDate"),
                                     .AgbOperator = reader.Item("AgbOperator"),
@@ -1511,7 +1511,7 @@ StillNotOpen:
                                 If intAantalCheck(intIndex) = 0 Then intAantalCheck(intIndex) = 1
                                 Behandeling.BehandelingsItem.Add(New Request.BehandelingsItem() With {
                                 .TreatmentID = intTreatmentIDCheck(intIndex),
-                                .Machtiging = bAddTreatmentCheck(intIndex),
+                                .Machtiging = bAuthorizedCheck(intIndex),
                                 .UPT = TariffCode2TrimmedExtendedCode(strTariffcodeCheck(intIndex)),
                                 .Element = strElementCheck(intIndex),
                                 .Honorarium = 0,
@@ -1519,9 +1519,9 @@ StillNotOpen:
                                 .Techniek = dblTechniekKostenCheck(intIndex),
                                 .Aantal = intAantalCheck(intIndex),
                                 .TreatmentDate = datTreatmentDatumCheck(intIndex),
-                                .AgbOperator = intOperatorAGBsCheck(intIndex),
-                                .AgbPraktijk = intPraktijkAGBsCheck(intIndex),
-                                .EMail = intOperatorEMailsCheck(intIndex),
+                                .AgbOperator = strOperatorAGBsCheck(intIndex),
+                                .AgbPraktijk = strPraktijkAGBsCheck(intIndex),
+                                .EMail = strOperatorEMailsCheck(intIndex),
                                 .Omschrijving = strOmschrijvingsCheck(intIndex)
                             })
                                 dblTechniekKostenCheck(intIndex) = 0

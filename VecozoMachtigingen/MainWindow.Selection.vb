@@ -364,12 +364,12 @@ Partial Public Class MainWindow
     Private Sub AddFileName(ByVal sInitialDirectory As String)
 
         Try
-            Dim sPat = VecozoMachtigingenModule.GetCurrentPath
+            Dim sPath = VecozoMachtigingenModule.GetCurrentPath
             ' The current path is expected to contain "MeldaVikLetters\", and the replacement
             ' drops that trailing backslash. For example "C:\Data\MeldaVikLetters\" becomes
             ' "C:\Data\MeldaVikXRays" for X-rays, and "C:\Data\" for the misc button, which passes
             ' an empty string. A path without that text is left as it is.
-            sPat = Replace(sPat, "MeldaVikLetters\", sInitialDirectory)
+            sPath = Replace(sPath, "MeldaVikLetters\", sInitialDirectory)
             Dim sFilter As String = Nothing
             Select Case sInitialDirectory
                 Case "MeldaVikXRays", "MeldaVikPhotos"
@@ -379,21 +379,21 @@ Partial Public Class MainWindow
                 Case Else
                     sFilter = "Alle bestanden (.DOC; .DOCX; .PDF; .TIFF; .JPG; .PNG;)|*.DOC; *.DOCX; *.PDF; *.TIFF; *.JPG; *.PNG;)"
                     ' The dialog opens in the patient-number folder only if that folder exists;
-                    ' otherwise it opens at sPat.
+                    ' otherwise it opens at sPath.
                     If Dir(VecozoMachtigingenModule.GetCurrentPath & "\" & "0", vbDirectory) <> "" Then
                         If Dir(VecozoMachtigingenModule.GetCurrentPath & "\" & VecozoMachtigingenModule.CurrentPatient.PatientNr, vbDirectory) <> "" Then
-                            sPat = VecozoMachtigingenModule.GetCurrentPath & VecozoMachtigingenModule.CurrentPatient.PatientNr & "\"
+                            sPath = VecozoMachtigingenModule.GetCurrentPath & VecozoMachtigingenModule.CurrentPatient.PatientNr & "\"
                         End If
                     Else
                         If Dir(VecozoMachtigingenModule.GetCurrentPath & "\" & VecozoMachtigingenModule.CurrentPatient.PatientNr, vbDirectory) <> "" Then
-                            sPat = VecozoMachtigingenModule.GetCurrentPath & VecozoMachtigingenModule.CurrentPatient.PatientNr & "\"
+                            sPath = VecozoMachtigingenModule.GetCurrentPath & VecozoMachtigingenModule.CurrentPatient.PatientNr & "\"
                         End If
                     End If
             End Select
 
             Dim dlg As OpenFileDialog = New OpenFileDialog With {
                 .Filter = sFilter,
-                .InitialDirectory = sPat,
+                .InitialDirectory = sPath,
                 .CheckFileExists = True,
                 .CheckPathExists = True
             }
@@ -402,27 +402,27 @@ Partial Public Class MainWindow
             ' CalculateSelectedItems.
             If dlg.ShowDialog() Then
 
-                Dim sFiName As String = dlg.FileName
+                Dim sFileName As String = dlg.FileName
                 Dim sShortName As String = dlg.SafeFileName
-                Dim bl As Boolean = False
+                Dim bAddFile As Boolean = False
                 Dim sURLImage As String = String.Empty
 
                 ' Only the extension decides the type, so a name like "scan.pdf.jpg" gets an
                 ' image preview.
                 Dim sExtension As String = IO.Path.GetExtension(sShortName).ToUpper
                 If sExtension = ".DOC" Or sExtension = ".DOCX" Then
-                    bl = True
+                    bAddFile = True
                     sURLImage = "/VecozoMachtigingen;component/Images/Word_365_" + m_strExtraLargeImageSource + ".png"
                 ElseIf sExtension = ".PDF" Then
-                    bl = True
+                    bAddFile = True
                     sURLImage = "/VecozoMachtigingen;component/Images/PDF_" + m_strExtraLargeImageSource + ".png"
                 ElseIf sExtension = ".TIFF" Or sExtension = ".JPG" Or sExtension = ".PNG" Then
-                    bl = True
+                    bAddFile = True
                     ' An image file is its own preview. Only letter and misc entries store
                     ' sURLImage; X-ray and photo entries do not.
-                    sURLImage = sFiName
+                    sURLImage = sFileName
                 Else
-                    bl = False
+                    bAddFile = False
                 End If
 
                 Dim lstBestand As ObservableCollection(Of Bestand)
@@ -439,25 +439,25 @@ Partial Public Class MainWindow
                         ' Duplicates are found by exact comparison of the full path and are
                         ' skipped without a message.
                         For Each X As XRay In lstXRay
-                            If X.XRay_URL_FullPath = sFiName Then
-                                bl = False
+                            If X.XRay_URL_FullPath = sFileName Then
+                                bAddFile = False
                                 Exit For
                             End If
                         Next
-                        If bl Then
+                        If bAddFile Then
                             ' Only a non-Nothing result is added; on Nothing the list stays
                             ' unchanged and the message below is shown.
-                            Dim imageData As Byte() = VecozoMachtigingenModule.ConvertFileToBase64(sFiName)
+                            Dim imageData As Byte() = VecozoMachtigingenModule.ReadFileBytes(sFileName)
                             If imageData Is Nothing Then
                                 MsgBox("Het bestand :" & System.Environment.NewLine & System.Environment.NewLine &
-                                       $"{sFiName}" & System.Environment.NewLine & System.Environment.NewLine &
+                                       $"{sFileName}" & System.Environment.NewLine & System.Environment.NewLine &
                                        "is al opgenomen in een lijst.", vbInformation + vbMsgBoxSetForeground, "MeldaVik")
                             Else
                                 lstXRay.Add(New XRay With {
                                               .IsChecked = True,
                                               .Patient_ID = VecozoMachtigingenModule.CurrentPatient.Patient_ID,
                                               .XRay_URL = sShortName,
-                                              .XRay_URL_FullPath = sFiName,
+                                              .XRay_URL_FullPath = sFileName,
                                               .XRay_Description = sShortName,
                                               .XRay_BinBytes = imageData,
                                               .XRay_ID = 1
@@ -472,23 +472,23 @@ Partial Public Class MainWindow
                         lstPhoto = VecozoMachtigingenModule.CurrentPhotos
 
                         For Each X As Photo In lstPhoto
-                            If X.Photo_URL_FullPath = sFiName Then
-                                bl = False
+                            If X.Photo_URL_FullPath = sFileName Then
+                                bAddFile = False
                                 Exit For
                             End If
                         Next
-                        If bl Then
-                            Dim imageData As Byte() = VecozoMachtigingenModule.ConvertFileToBase64(sFiName)
+                        If bAddFile Then
+                            Dim imageData As Byte() = VecozoMachtigingenModule.ReadFileBytes(sFileName)
                             If imageData Is Nothing Then
                                 MsgBox("Het bestand :" & System.Environment.NewLine & System.Environment.NewLine &
-                                       $"{sFiName}" & System.Environment.NewLine & System.Environment.NewLine &
+                                       $"{sFileName}" & System.Environment.NewLine & System.Environment.NewLine &
                                        "is al opgenomen in een lijst.", vbInformation + vbMsgBoxSetForeground, "MeldaVik")
                             Else
                                 lstPhoto.Add(New Photo With {
                                                           .IsChecked = True,
                                                           .Patient_ID = VecozoMachtigingenModule.CurrentPatient.Patient_ID,
                                                           .Photo_URL = sShortName,
-                                                          .Photo_URL_FullPath = sFiName,
+                                                          .Photo_URL_FullPath = sFileName,
                                                           .Photo_Description = sShortName,
                                                           .Photo_BinBytes = imageData,
                                                           .Photo_ID = 1})
@@ -503,16 +503,16 @@ Partial Public Class MainWindow
                         lstLetter = VecozoMachtigingenModule.CurrentLetters
 
                         For Each X As Letter In lstLetter
-                            If X.Letter_URL_FullPath = sFiName Then
-                                bl = False
+                            If X.Letter_URL_FullPath = sFileName Then
+                                bAddFile = False
                                 Exit For
                             End If
                         Next
-                        If bl Then
-                            Dim imageData As Byte() = VecozoMachtigingenModule.ConvertFileToBase64(sFiName)
+                        If bAddFile Then
+                            Dim imageData As Byte() = VecozoMachtigingenModule.ReadFileBytes(sFileName)
                             If imageData Is Nothing Then
                                 MsgBox("Het bestand :" & System.Environment.NewLine & System.Environment.NewLine &
-                                       $"{sFiName}" & System.Environment.NewLine & System.Environment.NewLine &
+                                       $"{sFileName}" & System.Environment.NewLine & System.Environment.NewLine &
                                        "is al opgenomen in een lijst.", vbInformation + vbMsgBoxSetForeground, "MeldaVik")
                             Else
 
@@ -520,7 +520,7 @@ Partial Public Class MainWindow
                                               .IsChecked = True,
                                               .Patient_ID = VecozoMachtigingenModule.CurrentPatient.Patient_ID,
                                               .Letter_URL = sShortName,
-                                              .Letter_URL_FullPath = sFiName,
+                                              .Letter_URL_FullPath = sFileName,
                                               .Letter_URL_ImagePath = sURLImage,
                                               .Letter_BinBytes = imageData,
                                               .Letter_ID = 1
@@ -534,24 +534,24 @@ Partial Public Class MainWindow
                         lstBestand = VecozoMachtigingenModule.CurrentBestanden
 
                         For Each X As Bestand In lstBestand
-                            If X.Bestand_URL_FullPath = sFiName Then
-                                bl = False
+                            If X.Bestand_URL_FullPath = sFileName Then
+                                bAddFile = False
                                 Exit For
                             End If
                         Next
 
-                        If bl Then
-                            Dim imageData As Byte() = VecozoMachtigingenModule.ConvertFileToBase64(sFiName)
+                        If bAddFile Then
+                            Dim imageData As Byte() = VecozoMachtigingenModule.ReadFileBytes(sFileName)
                             If imageData Is Nothing Then
                                 MsgBox("Het bestand :" & System.Environment.NewLine & System.Environment.NewLine &
-                                       $"{sFiName}" & System.Environment.NewLine & System.Environment.NewLine &
+                                       $"{sFileName}" & System.Environment.NewLine & System.Environment.NewLine &
                                        "is al opgenomen in een lijst.", vbInformation + vbMsgBoxSetForeground, "MeldaVik")
                             Else
                                 lstBestand.Add(New Bestand With {
                                               .IsChecked = True,
                                               .Patient_ID = VecozoMachtigingenModule.CurrentPatient.Patient_ID,
                                               .Bestand_URL = sShortName,
-                                              .Bestand_URL_FullPath = sFiName,
+                                              .Bestand_URL_FullPath = sFileName,
                                               .Bestand_URL_ImagePath = sURLImage,
                                               .Bestand_BinBytes = imageData,
                                               .Bestand_ID = 1

@@ -47,7 +47,7 @@ Module VecozoMachtigingenModule
     ''' set.
     ''' </summary>
     Private m_strCurrentPath As String = CurrentPath()
-    Private m_str509CertificateFriendlyName As String = String.Empty
+    Private m_strX509CertificateFriendlyName As String = String.Empty
     Private m_strURLVecozoMachtigingenAddress As String = String.Empty
     Private _strURLVecozoMachtigingen As String = String.Empty
     Private _strURLVecozoMachtigingenRetour As String = String.Empty
@@ -793,10 +793,10 @@ Module VecozoMachtigingenModule
     ''' </summary>
     Friend Property X509CertificateFriendlyName() As String
         Get
-            Return m_str509CertificateFriendlyName
+            Return m_strX509CertificateFriendlyName
         End Get
         Set(value As String)
-            m_str509CertificateFriendlyName = value
+            m_strX509CertificateFriendlyName = value
         End Set
     End Property
 
@@ -806,10 +806,10 @@ Module VecozoMachtigingenModule
     Friend Function GetVecozoCertificaatID() As String
         Dim strResult As String = Nothing
         Try
-            Dim fish As New VecozoMachtigingenX509CertificateRetriever(IsProduction, VecozoCertificaatID, ForceVecozoCertificaatID)
-            Dim certificate As X509Certificate2 = fish.Retrieve()
+            Dim objRetriever As New VecozoMachtigingenX509CertificateRetriever(IsProduction, VecozoCertificaatID, ForceVecozoCertificaatID)
+            Dim certificate As X509Certificate2 = objRetriever.Retrieve()
             If certificate IsNot Nothing Then
-                strResult = fish.VecozoCertificaatID
+                strResult = objRetriever.VecozoCertificaatID
             Else
                 MsgBox("Het certificaat voor VecozoMachtigingen is niet ingesteld.", vbInformation + vbMsgBoxSetForeground, "MeldaVik")
             End If
@@ -899,12 +899,12 @@ Module VecozoMachtigingenModule
     ''' Returns Nothing after showing a message when no certificate is found or the lookup throws.
     ''' </summary>
     Friend Function GetVecozoMachtigingenCertificates() As X509Certificate2
-        Dim strResult As X509Certificate2 = Nothing
+        Dim objResult As X509Certificate2 = Nothing
         Try
-            Dim fish As New VecozoMachtigingenX509CertificateRetriever(IsProduction, VecozoCertificaatID, ForceVecozoCertificaatID)
-            Dim certificate As X509Certificate2 = fish.Retrieve()
+            Dim objRetriever As New VecozoMachtigingenX509CertificateRetriever(IsProduction, VecozoCertificaatID, ForceVecozoCertificaatID)
+            Dim certificate As X509Certificate2 = objRetriever.Retrieve()
             If certificate IsNot Nothing Then
-                strResult = certificate
+                objResult = certificate
             Else
                 MsgBox("Het certificaat voor VecozoMachtigingen is niet ingesteld.", vbInformation + vbMsgBoxSetForeground, "MeldaVik")
             End If
@@ -912,7 +912,7 @@ Module VecozoMachtigingenModule
         Catch ex As Exception
             MsgBox("GetVecozoMachtigingenCertificates fout:" & Environment.NewLine & Environment.NewLine & ex.Message, vbInformation + vbMsgBoxSetForeground, "MeldaVik")
         End Try
-        Return strResult
+        Return objResult
     End Function
 
     ''' <summary>
@@ -1159,7 +1159,7 @@ Module VecozoMachtigingenModule
     ''' Returns the raw file bytes. It returns Nothing when the file is missing or any read error
     ''' occurs, and errors are swallowed. Files over 2 GB overflow CInt and also return Nothing.
     ''' </summary>
-    Friend Function ConvertFileToBase64(ByVal fileName As String) As Byte()
+    Friend Function ReadFileBytes(ByVal fileName As String) As Byte()
         Dim fileData As Byte() = Nothing
 
         'Read the file as an array of bytes
