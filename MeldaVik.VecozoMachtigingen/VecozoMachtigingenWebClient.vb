@@ -28,8 +28,7 @@ Public Class VecozoMachtigingenWebClient
     ''' The address must be http or https; any other scheme makes the DirectCast throw.
     ''' </summary>
     Public Function GetHttpWebRequest(ByVal address As System.Uri) As System.Net.HttpWebRequest
-        Dim httpWebRequest As HttpWebRequest = DirectCast(GetWebRequest(address), HttpWebRequest)
-        Return httpWebRequest
+        Return DirectCast(GetWebRequest(address), HttpWebRequest)
     End Function
 
 End Class

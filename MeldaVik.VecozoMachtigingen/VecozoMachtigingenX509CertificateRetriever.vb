@@ -37,7 +37,6 @@ Public Class VecozoMachtigingenX509CertificateRetriever
         ' ServicePointManager is limited to TLS 1.1 or 1.2.
         System.Net.ServicePointManager.SecurityProtocol = SecurityProtocolType.Tls11 Or _
                                    SecurityProtocolType.Tls12
-        Dim sc As System.Net.SecurityProtocolType = Net.ServicePointManager.SecurityProtocol
 
         Dim x509certificate2 As X509Certificate2 = Nothing
         Try

@@ -98,7 +98,6 @@ Partial Public Class MainWindow
     Private Sub MyPhotos_Click(ByVal sender As System.Object, ByVal e As System.Windows.RoutedEventArgs)
         Try
             If lstPhotos.SelectedIndex > -1 Then
-                Dim TempFilePath As String = String.Empty
 
                 Dim TempFilePhotoPath As String = CType(lstPhotos.SelectedItem, Request.Photo).Photo_URL_FullPath
 
@@ -117,7 +116,6 @@ Partial Public Class MainWindow
     Private Sub MyXRays_Click(ByVal sender As System.Object, ByVal e As System.Windows.RoutedEventArgs)
         Try
             If lstXRays.SelectedIndex > -1 Then
-                Dim TempFilePath As String = String.Empty
 
                 Dim TempFileXRayPath As String = CType(lstXRays.SelectedItem, Request.XRay).XRay_URL_FullPath
 
@@ -136,7 +134,6 @@ Partial Public Class MainWindow
     Private Sub MyLetters_Click(ByVal sender As System.Object, ByVal e As System.Windows.RoutedEventArgs)
         Try
             If lstBrieven.SelectedIndex > -1 Then
-                Dim TempFilePath As String = String.Empty
 
                 Dim TempFileLetterPath As String = CType(lstBrieven.SelectedItem, Request.Letter).Letter_URL_FullPath
 
@@ -155,7 +152,6 @@ Partial Public Class MainWindow
     Private Sub MyBestand_Click(ByVal sender As System.Object, ByVal e As System.Windows.RoutedEventArgs)
         Try
             If lstBestanden.SelectedIndex > -1 Then
-                Dim TempFilePath As String = String.Empty
 
                 Dim TempFileBestandPath As String = CType(lstBestanden.SelectedItem, Request.Bestand).Bestand_URL_FullPath
 

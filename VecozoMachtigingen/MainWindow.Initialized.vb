@@ -25,8 +25,7 @@ Partial Public Class MainWindow
         ' on the UI thread before the window renders, so after the handler returns only the hidden
         ' state remains.
         WaitingProgressBar.IsIndeterminate = True
-        ' The string has no decimal or group separator, so CDbl returns 150 in any culture.
-        WaitingProgressBar.Width = CDbl("150")
+        WaitingProgressBar.Width = 150
         WaitingProgressBar.Visibility = Visibility.Visible
 
         lblStatusBarAccesstext.Content = "Gereed"
@@ -564,7 +563,7 @@ Partial Public Class MainWindow
         ' Hidden still reserves layout space for the bar. Setting Width from 150 to 0 shrinks that
         ' reserved slot to nothing across.
         WaitingProgressBar.Visibility = Visibility.Hidden
-        WaitingProgressBar.Width = CDbl("0")
+        WaitingProgressBar.Width = 0
 
     End Sub
 

@@ -341,9 +341,8 @@ Partial Public Class MainWindow
         ' A negative top margin equal to the toolbar's measured height pulls the ribbon up over
         ' the hidden quick access toolbar. If layout has not run yet, the height is 0 and the
         ' margin has no effect.
-        Dim Value As Double = -RibbonQuickAccessToolBar.ActualHeight
         Dim myThickness As New Thickness()
-        myThickness.Top = Value
+        myThickness.Top = -RibbonQuickAccessToolBar.ActualHeight
         myThickness.Bottom = 0
         Ribbon.Margin = myThickness
         RibbonQuickAccessToolBar.Visibility = System.Windows.Visibility.Hidden

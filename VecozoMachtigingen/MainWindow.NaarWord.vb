@@ -329,8 +329,7 @@ Partial Public Class MainWindow
 
                                 'kolom 2
                                 iColumn += 1
-                                Dim iAantal As Integer = rBehandelingsItems.Aantal
-                                strHeader = iAantal.ToString
+                                strHeader = rBehandelingsItems.Aantal.ToString
                                 .Cell(iRow, iColumn).Range.Font.Size = 10
                                 .Cell(iRow, iColumn).Range.Font.Bold = 0
                                 .Cell(iRow, iColumn).Range.Orientation = Microsoft.Office.Interop.Word.WdTextOrientation.wdTextOrientationHorizontal

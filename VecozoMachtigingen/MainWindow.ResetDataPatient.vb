@@ -796,8 +796,7 @@ StillNotOpen:
                             Dim lbiOperator2 As ListBoxItem = New ListBoxItem()
                             lbiOperator2.Content = CStr(reader.Item("Operator_ID")) + " - " + CStr(reader.Item("OperatorFirstAndLastName")) + ", " + CStr(reader.Item("Profession"))
                             lbiOperator2.Tag = CInt(reader.Item("Operator_ID"))
-                            lbiOperator = lbiOperator2
-                            Me.cboAanvrager.Items.Add(lbiOperator)
+                            Me.cboAanvrager.Items.Add(lbiOperator2)
                         End If
                     End While
                     reader.Close()

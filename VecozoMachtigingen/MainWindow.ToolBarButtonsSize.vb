@@ -25,7 +25,6 @@ Partial Public Class MainWindow
             ' M11 is device pixels per DIP horizontally: 1.0 at 96 DPI, 1.5 at 144 DPI, 2.0 at 192
             ' DPI.
             Dim matrix As Matrix = PresentationSource.FromVisual(Me).CompositionTarget.TransformToDevice
-            Dim scaleTransform As New ScaleTransform(1 / matrix.M11, 1 / matrix.M22)
             ' Only the horizontal scale is tested. The largest threshold is checked first so that
             ' 2.0 does not fall into the 1.5 branch.
             If matrix.M11 >= 2 Then

@@ -105,8 +105,6 @@ Partial Public Class MainWindow
                 ServicePointManager.SecurityProtocol =
                     SecurityProtocolType.Tls12
 
-                Dim strSecurityProtocolType = ServicePointManager.SecurityProtocol
-
                 Try
                     lblClickFirst.Content = "Openen van de website van Vecozo..."
 

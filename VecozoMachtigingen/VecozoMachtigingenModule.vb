@@ -936,10 +936,9 @@ Module VecozoMachtigingenModule
                 Dim certificaat As X509Certificate2 = GetVecozoMachtigingenCertificates()
                 If certificaat IsNot Nothing Then
 
-                    Dim strAddress = URLVecozoMachtigingenAddress
                     Dim client As MachtigingInstroomServiceWebReference.MachtigingenZorgverlenerInstroomController = New MachtigingInstroomServiceWebReference.MachtigingenZorgverlenerInstroomController()
                     client.ClientCertificates.Add(certificaat)
-                    client.Url = strAddress
+                    client.Url = URLVecozoMachtigingenAddress
                     client.SoapVersion = SoapProtocolVersion.Soap12
 
                     Dim MachtigingsaanvraagInstroomRequest As MachtigingInstroomServiceWebReference.MachtigingsaanvraagInstroomType = New MachtigingInstroomServiceWebReference.MachtigingsaanvraagInstroomType()
@@ -1124,7 +1123,7 @@ Module VecozoMachtigingenModule
                     MachtigingsaanvraagInstroomRequest.Bestanden = Bestanden
                     MachtigingsaanvraagInstroomRequest.AangevraagdePrestaties = AangevraagdePrestatie
                     MachtigingsaanvraagInstroomRequest.Begindatum = Today()
-                    MachtigingsaanvraagInstroomRequest.Zorgsoort = CInt(2)
+                    MachtigingsaanvraagInstroomRequest.Zorgsoort = 2
                     MachtigingsaanvraagInstroomRequest.Specialisme = "1200"         ' Kaakchirurgie = 1200
 
                     ' The same tag that chose the patient identifiers is sent as the kind of

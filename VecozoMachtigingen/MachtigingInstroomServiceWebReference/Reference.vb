@@ -870,7 +870,7 @@ Namespace MachtigingInstroomServiceWebReference
         
         Public ReadOnly Property Result() As Long
             Get
-                ' Same guard as in IsCompletedEventArgs for IsAlive: an error or cancellation
+                ' Same guard as in IsAliveCompletedEventArgs: an error or cancellation
                 ' throws before the id is read.
                 Me.RaiseExceptionIfNecessary
                 Return CType(Me.results(0),Long)
