@@ -10,7 +10,6 @@ Imports System.Net.Mime.MediaTypeNames
 Imports System.Data.SqlClient
 
 
-Imports VecozoMachtigingen.clsINI
 Imports MeldaVik.VecozoMachtigingen
 
 Imports Microsoft.Web.WebView2.Wpf

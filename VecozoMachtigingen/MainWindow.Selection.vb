@@ -4,7 +4,6 @@ Imports System.Windows
 Imports System.Windows.Controls.Primitives
 Imports System.Windows.Media
 Imports Microsoft.Win32
-Imports MeldaVik.VecozoMachtigingen.Common
 Imports MeldaVik.VecozoMachtigingen.Request
 
 Partial Public Class MainWindow

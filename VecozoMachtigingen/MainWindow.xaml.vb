@@ -4,11 +4,9 @@ Imports System.Windows.Controls
 Imports System.Windows.Controls.Primitives
 Imports System.Runtime.InteropServices
 Imports MeldaVik.VecozoMachtigingen
-Imports Microsoft.Office.Core
 Imports Microsoft.Office.Interop
 Imports System.Security.Cryptography.X509Certificates
 Imports System.Windows.Controls.Ribbon
-Imports System.Reflection.Metadata
 Imports Microsoft.Web.WebView2.Core
 Imports System.Windows.Threading
 
